@@ -1,0 +1,534 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class DatabaseODBC
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DatabaseODBC))
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog()
+        Me.OpenFileDialog2 = New System.Windows.Forms.OpenFileDialog()
+        Me.LabelDataSource = New System.Windows.Forms.Label()
+        Me.ListBoxODBC = New System.Windows.Forms.ListBox()
+        Me.frm1 = New System.Windows.Forms.GroupBox()
+        Me.GroupBoxSecurity = New System.Windows.Forms.GroupBox()
+        Me.TextBoxPassword = New System.Windows.Forms.TextBox()
+        Me.LabelPassword = New System.Windows.Forms.Label()
+        Me.TextBoxUsername = New System.Windows.Forms.TextBox()
+        Me.LabelUsername = New System.Windows.Forms.Label()
+        Me.ButtonTest = New System.Windows.Forms.Button()
+        Me.frm4 = New System.Windows.Forms.GroupBox()
+        Me.ButtonCustomFilter = New System.Windows.Forms.Button()
+        Me.CheckBoxCustomFilter = New System.Windows.Forms.CheckBox()
+        Me.TextBoxCustomFilter = New System.Windows.Forms.TextBox()
+        Me.frm5 = New System.Windows.Forms.GroupBox()
+        Me.btnUp = New System.Windows.Forms.Button()
+        Me.btnDown = New System.Windows.Forms.Button()
+        Me.ListBoxSortedDataColumns = New System.Windows.Forms.ListBox()
+        Me.frm3 = New System.Windows.Forms.GroupBox()
+        Me.ListBoxDataColumns = New System.Windows.Forms.CheckedListBox()
+        Me.frm2 = New System.Windows.Forms.GroupBox()
+        Me.ButtonTest2 = New System.Windows.Forms.Button()
+        Me.NumericUpDownRefreshRate = New System.Windows.Forms.NumericUpDown()
+        Me.LabelRefreshRate = New System.Windows.Forms.Label()
+        Me.RadioButtonCustomSQL = New System.Windows.Forms.RadioButton()
+        Me.RadioButtonDataObjects = New System.Windows.Forms.RadioButton()
+        Me.TextBoxCustomSQL = New System.Windows.Forms.TextBox()
+        Me.ListBoxDataObjects = New System.Windows.Forms.ListBox()
+        Me.ButtonCancel = New System.Windows.Forms.Button()
+        Me.ButtonPrevious = New System.Windows.Forms.Button()
+        Me.ButtonNext = New System.Windows.Forms.Button()
+        Me.ButtonClose = New System.Windows.Forms.Button()
+        Me.frm1.SuspendLayout()
+        Me.GroupBoxSecurity.SuspendLayout()
+        Me.frm4.SuspendLayout()
+        Me.frm5.SuspendLayout()
+        Me.frm3.SuspendLayout()
+        Me.frm2.SuspendLayout()
+        CType(Me.NumericUpDownRefreshRate, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'OpenFileDialog1
+        '
+        '
+        'OpenFileDialog2
+        '
+        '
+        'LabelDataSource
+        '
+        Me.LabelDataSource.AutoSize = True
+        Me.LabelDataSource.Location = New System.Drawing.Point(7, 32)
+        Me.LabelDataSource.Name = "LabelDataSource"
+        Me.LabelDataSource.Size = New System.Drawing.Size(161, 15)
+        Me.LabelDataSource.TabIndex = 28
+        Me.LabelDataSource.Text = "Available ODBC connections:"
+        '
+        'ListBoxODBC
+        '
+        Me.ListBoxODBC.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ListBoxODBC.FormattingEnabled = True
+        Me.ListBoxODBC.ItemHeight = 15
+        Me.ListBoxODBC.Location = New System.Drawing.Point(10, 51)
+        Me.ListBoxODBC.Margin = New System.Windows.Forms.Padding(10, 4, 11, 0)
+        Me.ListBoxODBC.Name = "ListBoxODBC"
+        Me.ListBoxODBC.Size = New System.Drawing.Size(520, 167)
+        Me.ListBoxODBC.TabIndex = 0
+        '
+        'frm1
+        '
+        Me.frm1.BackColor = System.Drawing.SystemColors.Control
+        Me.frm1.Controls.Add(Me.GroupBoxSecurity)
+        Me.frm1.Controls.Add(Me.ButtonTest)
+        Me.frm1.Controls.Add(Me.ListBoxODBC)
+        Me.frm1.Controls.Add(Me.LabelDataSource)
+        Me.frm1.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.frm1.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.frm1.Location = New System.Drawing.Point(11, 11)
+        Me.frm1.Margin = New System.Windows.Forms.Padding(6)
+        Me.frm1.Name = "frm1"
+        Me.frm1.Padding = New System.Windows.Forms.Padding(10, 10, 10, 11)
+        Me.frm1.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.frm1.Size = New System.Drawing.Size(551, 381)
+        Me.frm1.TabIndex = 29
+        Me.frm1.TabStop = False
+        Me.frm1.Text = "Locate the ODBC database that you want to use"
+        '
+        'GroupBoxSecurity
+        '
+        Me.GroupBoxSecurity.Controls.Add(Me.TextBoxPassword)
+        Me.GroupBoxSecurity.Controls.Add(Me.LabelPassword)
+        Me.GroupBoxSecurity.Controls.Add(Me.TextBoxUsername)
+        Me.GroupBoxSecurity.Controls.Add(Me.LabelUsername)
+        Me.GroupBoxSecurity.Location = New System.Drawing.Point(10, 234)
+        Me.GroupBoxSecurity.Margin = New System.Windows.Forms.Padding(10, 11, 10, 0)
+        Me.GroupBoxSecurity.Name = "GroupBoxSecurity"
+        Me.GroupBoxSecurity.Size = New System.Drawing.Size(520, 97)
+        Me.GroupBoxSecurity.TabIndex = 32
+        Me.GroupBoxSecurity.TabStop = False
+        Me.GroupBoxSecurity.Text = "Security"
+        '
+        'TextBoxPassword
+        '
+        Me.TextBoxPassword.Location = New System.Drawing.Point(107, 59)
+        Me.TextBoxPassword.Margin = New System.Windows.Forms.Padding(10)
+        Me.TextBoxPassword.Name = "TextBoxPassword"
+        Me.TextBoxPassword.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
+        Me.TextBoxPassword.Size = New System.Drawing.Size(398, 23)
+        Me.TextBoxPassword.TabIndex = 1
+        Me.TextBoxPassword.TabStop = False
+        '
+        'LabelPassword
+        '
+        Me.LabelPassword.AutoSize = True
+        Me.LabelPassword.Location = New System.Drawing.Point(7, 62)
+        Me.LabelPassword.Name = "LabelPassword"
+        Me.LabelPassword.Size = New System.Drawing.Size(60, 15)
+        Me.LabelPassword.TabIndex = 32
+        Me.LabelPassword.Text = "Password:"
+        '
+        'TextBoxUsername
+        '
+        Me.TextBoxUsername.Location = New System.Drawing.Point(107, 29)
+        Me.TextBoxUsername.Margin = New System.Windows.Forms.Padding(10, 16, 11, 0)
+        Me.TextBoxUsername.Name = "TextBoxUsername"
+        Me.TextBoxUsername.Size = New System.Drawing.Size(398, 23)
+        Me.TextBoxUsername.TabIndex = 0
+        Me.TextBoxUsername.TabStop = False
+        '
+        'LabelUsername
+        '
+        Me.LabelUsername.AutoSize = True
+        Me.LabelUsername.Location = New System.Drawing.Point(7, 32)
+        Me.LabelUsername.Name = "LabelUsername"
+        Me.LabelUsername.Size = New System.Drawing.Size(63, 15)
+        Me.LabelUsername.TabIndex = 30
+        Me.LabelUsername.Text = "Username:"
+        '
+        'ButtonTest
+        '
+        Me.ButtonTest.Enabled = False
+        Me.ButtonTest.Location = New System.Drawing.Point(13, 342)
+        Me.ButtonTest.Margin = New System.Windows.Forms.Padding(3, 11, 3, 5)
+        Me.ButtonTest.Name = "ButtonTest"
+        Me.ButtonTest.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonTest.TabIndex = 1
+        Me.ButtonTest.Text = "Test"
+        '
+        'frm4
+        '
+        Me.frm4.BackColor = System.Drawing.SystemColors.Control
+        Me.frm4.Controls.Add(Me.ButtonCustomFilter)
+        Me.frm4.Controls.Add(Me.CheckBoxCustomFilter)
+        Me.frm4.Controls.Add(Me.TextBoxCustomFilter)
+        Me.frm4.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.frm4.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.frm4.Location = New System.Drawing.Point(11, 11)
+        Me.frm4.Margin = New System.Windows.Forms.Padding(6)
+        Me.frm4.Name = "frm4"
+        Me.frm4.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.frm4.Size = New System.Drawing.Size(551, 381)
+        Me.frm4.TabIndex = 36
+        Me.frm4.TabStop = False
+        Me.frm4.Text = "Enter a custom filter to limit the data to want you need to display"
+        '
+        'ButtonCustomFilter
+        '
+        Me.ButtonCustomFilter.Enabled = False
+        Me.ButtonCustomFilter.Location = New System.Drawing.Point(28, 345)
+        Me.ButtonCustomFilter.Margin = New System.Windows.Forms.Padding(10, 0, 10, 10)
+        Me.ButtonCustomFilter.Name = "ButtonCustomFilter"
+        Me.ButtonCustomFilter.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonCustomFilter.TabIndex = 2
+        Me.ButtonCustomFilter.Text = "Test"
+        '
+        'CheckBoxCustomFilter
+        '
+        Me.CheckBoxCustomFilter.AutoSize = True
+        Me.CheckBoxCustomFilter.Location = New System.Drawing.Point(10, 32)
+        Me.CheckBoxCustomFilter.Name = "CheckBoxCustomFilter"
+        Me.CheckBoxCustomFilter.Size = New System.Drawing.Size(149, 19)
+        Me.CheckBoxCustomFilter.TabIndex = 0
+        Me.CheckBoxCustomFilter.Text = "Apply this custom filter"
+        Me.CheckBoxCustomFilter.UseVisualStyleBackColor = True
+        '
+        'TextBoxCustomFilter
+        '
+        Me.TextBoxCustomFilter.Enabled = False
+        Me.TextBoxCustomFilter.Location = New System.Drawing.Point(28, 61)
+        Me.TextBoxCustomFilter.Margin = New System.Windows.Forms.Padding(10, 7, 11, 7)
+        Me.TextBoxCustomFilter.Multiline = True
+        Me.TextBoxCustomFilter.Name = "TextBoxCustomFilter"
+        Me.TextBoxCustomFilter.Size = New System.Drawing.Size(509, 277)
+        Me.TextBoxCustomFilter.TabIndex = 0
+        Me.TextBoxCustomFilter.TabStop = False
+        '
+        'frm5
+        '
+        Me.frm5.BackColor = System.Drawing.SystemColors.Control
+        Me.frm5.Controls.Add(Me.btnUp)
+        Me.frm5.Controls.Add(Me.btnDown)
+        Me.frm5.Controls.Add(Me.ListBoxSortedDataColumns)
+        Me.frm5.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.frm5.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.frm5.Location = New System.Drawing.Point(11, 11)
+        Me.frm5.Margin = New System.Windows.Forms.Padding(6)
+        Me.frm5.Name = "frm5"
+        Me.frm5.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.frm5.Size = New System.Drawing.Size(551, 381)
+        Me.frm5.TabIndex = 0
+        Me.frm5.TabStop = False
+        Me.frm5.Text = "Set the desired order of the columns"
+        '
+        'btnUp
+        '
+        Me.btnUp.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnUp.BackColor = System.Drawing.Color.Transparent
+        Me.btnUp.Image = CType(resources.GetObject("btnUp.Image"), System.Drawing.Image)
+        Me.btnUp.Location = New System.Drawing.Point(509, 32)
+        Me.btnUp.Margin = New System.Windows.Forms.Padding(3, 3, 11, 7)
+        Me.btnUp.Name = "btnUp"
+        Me.btnUp.Size = New System.Drawing.Size(28, 28)
+        Me.btnUp.TabIndex = 1
+        Me.btnUp.UseVisualStyleBackColor = False
+        '
+        'btnDown
+        '
+        Me.btnDown.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnDown.BackColor = System.Drawing.Color.Transparent
+        Me.btnDown.Image = CType(resources.GetObject("btnDown.Image"), System.Drawing.Image)
+        Me.btnDown.Location = New System.Drawing.Point(509, 67)
+        Me.btnDown.Margin = New System.Windows.Forms.Padding(3, 0, 3, 3)
+        Me.btnDown.Name = "btnDown"
+        Me.btnDown.Size = New System.Drawing.Size(28, 28)
+        Me.btnDown.TabIndex = 1
+        Me.btnDown.UseVisualStyleBackColor = False
+        '
+        'ListBoxSortedDataColumns
+        '
+        Me.ListBoxSortedDataColumns.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ListBoxSortedDataColumns.FormattingEnabled = True
+        Me.ListBoxSortedDataColumns.ItemHeight = 15
+        Me.ListBoxSortedDataColumns.Location = New System.Drawing.Point(10, 32)
+        Me.ListBoxSortedDataColumns.Margin = New System.Windows.Forms.Padding(10, 10, 10, 11)
+        Me.ListBoxSortedDataColumns.Name = "ListBoxSortedDataColumns"
+        Me.ListBoxSortedDataColumns.Size = New System.Drawing.Size(482, 332)
+        Me.ListBoxSortedDataColumns.TabIndex = 0
+        '
+        'frm3
+        '
+        Me.frm3.BackColor = System.Drawing.SystemColors.Control
+        Me.frm3.Controls.Add(Me.ListBoxDataColumns)
+        Me.frm3.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.frm3.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.frm3.Location = New System.Drawing.Point(11, 11)
+        Me.frm3.Margin = New System.Windows.Forms.Padding(6)
+        Me.frm3.Name = "frm3"
+        Me.frm3.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.frm3.Size = New System.Drawing.Size(551, 381)
+        Me.frm3.TabIndex = 38
+        Me.frm3.TabStop = False
+        Me.frm3.Text = "Select the data column that you want to display in the ticker"
+        '
+        'ListBoxDataColumns
+        '
+        Me.ListBoxDataColumns.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ListBoxDataColumns.CheckOnClick = True
+        Me.ListBoxDataColumns.FormattingEnabled = True
+        Me.ListBoxDataColumns.Location = New System.Drawing.Point(10, 32)
+        Me.ListBoxDataColumns.Margin = New System.Windows.Forms.Padding(10, 10, 11, 11)
+        Me.ListBoxDataColumns.Name = "ListBoxDataColumns"
+        Me.ListBoxDataColumns.Size = New System.Drawing.Size(527, 326)
+        Me.ListBoxDataColumns.TabIndex = 0
+        '
+        'frm2
+        '
+        Me.frm2.BackColor = System.Drawing.SystemColors.Control
+        Me.frm2.Controls.Add(Me.ButtonTest2)
+        Me.frm2.Controls.Add(Me.NumericUpDownRefreshRate)
+        Me.frm2.Controls.Add(Me.LabelRefreshRate)
+        Me.frm2.Controls.Add(Me.RadioButtonCustomSQL)
+        Me.frm2.Controls.Add(Me.RadioButtonDataObjects)
+        Me.frm2.Controls.Add(Me.TextBoxCustomSQL)
+        Me.frm2.Controls.Add(Me.ListBoxDataObjects)
+        Me.frm2.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.frm2.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.frm2.Location = New System.Drawing.Point(11, 11)
+        Me.frm2.Margin = New System.Windows.Forms.Padding(6)
+        Me.frm2.Name = "frm2"
+        Me.frm2.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.frm2.Size = New System.Drawing.Size(551, 381)
+        Me.frm2.TabIndex = 39
+        Me.frm2.TabStop = False
+        Me.frm2.Text = "Select the table or query you want to use or enter your own custom SQL statement"
+        '
+        'ButtonTest2
+        '
+        Me.ButtonTest2.Location = New System.Drawing.Point(28, 311)
+        Me.ButtonTest2.Margin = New System.Windows.Forms.Padding(3, 0, 3, 7)
+        Me.ButtonTest2.Name = "ButtonTest2"
+        Me.ButtonTest2.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonTest2.TabIndex = 4
+        Me.ButtonTest2.Text = "Test"
+        '
+        'NumericUpDownRefreshRate
+        '
+        Me.NumericUpDownRefreshRate.Location = New System.Drawing.Point(255, 344)
+        Me.NumericUpDownRefreshRate.Margin = New System.Windows.Forms.Padding(3, 3, 3, 11)
+        Me.NumericUpDownRefreshRate.Maximum = New Decimal(New Integer() {1410065407, 2, 0, 0})
+        Me.NumericUpDownRefreshRate.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.NumericUpDownRefreshRate.Name = "NumericUpDownRefreshRate"
+        Me.NumericUpDownRefreshRate.Size = New System.Drawing.Size(60, 23)
+        Me.NumericUpDownRefreshRate.TabIndex = 5
+        Me.NumericUpDownRefreshRate.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.NumericUpDownRefreshRate.ThousandsSeparator = True
+        Me.NumericUpDownRefreshRate.Value = New Decimal(New Integer() {5, 0, 0, 0})
+        '
+        'LabelRefreshRate
+        '
+        Me.LabelRefreshRate.AutoSize = True
+        Me.LabelRefreshRate.Location = New System.Drawing.Point(7, 346)
+        Me.LabelRefreshRate.Name = "LabelRefreshRate"
+        Me.LabelRefreshRate.Size = New System.Drawing.Size(215, 15)
+        Me.LabelRefreshRate.TabIndex = 0
+        Me.LabelRefreshRate.Text = "Number of seconds between 2 queries: "
+        '
+        'RadioButtonCustomSQL
+        '
+        Me.RadioButtonCustomSQL.AutoSize = True
+        Me.RadioButtonCustomSQL.Location = New System.Drawing.Point(10, 188)
+        Me.RadioButtonCustomSQL.Margin = New System.Windows.Forms.Padding(3, 11, 3, 3)
+        Me.RadioButtonCustomSQL.Name = "RadioButtonCustomSQL"
+        Me.RadioButtonCustomSQL.Size = New System.Drawing.Size(91, 19)
+        Me.RadioButtonCustomSQL.TabIndex = 2
+        Me.RadioButtonCustomSQL.TabStop = True
+        Me.RadioButtonCustomSQL.Text = "Custom SQL"
+        Me.RadioButtonCustomSQL.UseVisualStyleBackColor = True
+        '
+        'RadioButtonDataObjects
+        '
+        Me.RadioButtonDataObjects.AutoSize = True
+        Me.RadioButtonDataObjects.Checked = True
+        Me.RadioButtonDataObjects.Location = New System.Drawing.Point(10, 29)
+        Me.RadioButtonDataObjects.Margin = New System.Windows.Forms.Padding(3, 13, 3, 3)
+        Me.RadioButtonDataObjects.Name = "RadioButtonDataObjects"
+        Me.RadioButtonDataObjects.Size = New System.Drawing.Size(140, 19)
+        Me.RadioButtonDataObjects.TabIndex = 0
+        Me.RadioButtonDataObjects.TabStop = True
+        Me.RadioButtonDataObjects.Text = "Available data objects"
+        Me.RadioButtonDataObjects.UseVisualStyleBackColor = True
+        '
+        'TextBoxCustomSQL
+        '
+        Me.TextBoxCustomSQL.Location = New System.Drawing.Point(28, 217)
+        Me.TextBoxCustomSQL.Margin = New System.Windows.Forms.Padding(10, 7, 10, 7)
+        Me.TextBoxCustomSQL.Multiline = True
+        Me.TextBoxCustomSQL.Name = "TextBoxCustomSQL"
+        Me.TextBoxCustomSQL.Size = New System.Drawing.Size(509, 87)
+        Me.TextBoxCustomSQL.TabIndex = 3
+        Me.TextBoxCustomSQL.TabStop = False
+        '
+        'ListBoxDataObjects
+        '
+        Me.ListBoxDataObjects.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.ListBoxDataObjects.FormattingEnabled = True
+        Me.ListBoxDataObjects.ItemHeight = 15
+        Me.ListBoxDataObjects.Location = New System.Drawing.Point(28, 58)
+        Me.ListBoxDataObjects.Margin = New System.Windows.Forms.Padding(10, 7, 11, 3)
+        Me.ListBoxDataObjects.Name = "ListBoxDataObjects"
+        Me.ListBoxDataObjects.Size = New System.Drawing.Size(509, 122)
+        Me.ListBoxDataObjects.TabIndex = 1
+        '
+        'ButtonCancel
+        '
+        Me.ButtonCancel.BackColor = System.Drawing.SystemColors.Control
+        Me.ButtonCancel.Cursor = System.Windows.Forms.Cursors.Default
+        Me.ButtonCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.ButtonCancel.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ButtonCancel.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.ButtonCancel.Location = New System.Drawing.Point(232, 404)
+        Me.ButtonCancel.Margin = New System.Windows.Forms.Padding(7, 3, 3, 3)
+        Me.ButtonCancel.Name = "ButtonCancel"
+        Me.ButtonCancel.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ButtonCancel.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonCancel.TabIndex = 1
+        Me.ButtonCancel.Text = "Cancel"
+        Me.ButtonCancel.UseVisualStyleBackColor = False
+        '
+        'ButtonPrevious
+        '
+        Me.ButtonPrevious.BackColor = System.Drawing.SystemColors.Control
+        Me.ButtonPrevious.Cursor = System.Windows.Forms.Cursors.Default
+        Me.ButtonPrevious.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ButtonPrevious.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.ButtonPrevious.Location = New System.Drawing.Point(317, 404)
+        Me.ButtonPrevious.Margin = New System.Windows.Forms.Padding(7, 3, 3, 3)
+        Me.ButtonPrevious.Name = "ButtonPrevious"
+        Me.ButtonPrevious.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ButtonPrevious.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonPrevious.TabIndex = 2
+        Me.ButtonPrevious.Text = "Previous"
+        Me.ButtonPrevious.UseVisualStyleBackColor = False
+        '
+        'ButtonNext
+        '
+        Me.ButtonNext.BackColor = System.Drawing.SystemColors.Control
+        Me.ButtonNext.Cursor = System.Windows.Forms.Cursors.Default
+        Me.ButtonNext.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ButtonNext.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.ButtonNext.Location = New System.Drawing.Point(402, 404)
+        Me.ButtonNext.Margin = New System.Windows.Forms.Padding(7, 3, 3, 3)
+        Me.ButtonNext.Name = "ButtonNext"
+        Me.ButtonNext.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ButtonNext.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonNext.TabIndex = 3
+        Me.ButtonNext.Text = "Next"
+        Me.ButtonNext.UseVisualStyleBackColor = False
+        '
+        'ButtonClose
+        '
+        Me.ButtonClose.BackColor = System.Drawing.SystemColors.Control
+        Me.ButtonClose.Cursor = System.Windows.Forms.Cursors.Default
+        Me.ButtonClose.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.ButtonClose.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ButtonClose.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.ButtonClose.Location = New System.Drawing.Point(487, 404)
+        Me.ButtonClose.Margin = New System.Windows.Forms.Padding(7, 1, 11, 3)
+        Me.ButtonClose.Name = "ButtonClose"
+        Me.ButtonClose.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ButtonClose.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonClose.TabIndex = 4
+        Me.ButtonClose.Text = "Close"
+        Me.ButtonClose.UseVisualStyleBackColor = False
+        '
+        'DatabaseODBC
+        '
+        Me.AcceptButton = Me.ButtonClose
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.ButtonCancel
+        Me.ClientSize = New System.Drawing.Size(573, 437)
+        Me.Controls.Add(Me.ButtonCancel)
+        Me.Controls.Add(Me.ButtonPrevious)
+        Me.Controls.Add(Me.ButtonNext)
+        Me.Controls.Add(Me.ButtonClose)
+        Me.Controls.Add(Me.frm5)
+        Me.Controls.Add(Me.frm1)
+        Me.Controls.Add(Me.frm2)
+        Me.Controls.Add(Me.frm3)
+        Me.Controls.Add(Me.frm4)
+        Me.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "DatabaseODBC"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "ODBC database"
+        Me.frm1.ResumeLayout(False)
+        Me.frm1.PerformLayout()
+        Me.GroupBoxSecurity.ResumeLayout(False)
+        Me.GroupBoxSecurity.PerformLayout()
+        Me.frm4.ResumeLayout(False)
+        Me.frm4.PerformLayout()
+        Me.frm5.ResumeLayout(False)
+        Me.frm3.ResumeLayout(False)
+        Me.frm2.ResumeLayout(False)
+        Me.frm2.PerformLayout()
+        CType(Me.NumericUpDownRefreshRate, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Public WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents OpenFileDialog2 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents LabelDataSource As System.Windows.Forms.Label
+    Friend WithEvents ListBoxODBC As System.Windows.Forms.ListBox
+    Public WithEvents frm1 As System.Windows.Forms.GroupBox
+    Friend WithEvents ButtonTest As System.Windows.Forms.Button
+    Public WithEvents frm4 As System.Windows.Forms.GroupBox
+    Friend WithEvents ButtonCustomFilter As System.Windows.Forms.Button
+    Friend WithEvents CheckBoxCustomFilter As System.Windows.Forms.CheckBox
+    Friend WithEvents TextBoxCustomFilter As System.Windows.Forms.TextBox
+    Public WithEvents frm5 As System.Windows.Forms.GroupBox
+    Friend WithEvents btnUp As System.Windows.Forms.Button
+    Friend WithEvents btnDown As System.Windows.Forms.Button
+    Friend WithEvents ListBoxSortedDataColumns As System.Windows.Forms.ListBox
+    Public WithEvents frm3 As System.Windows.Forms.GroupBox
+    Friend WithEvents ListBoxDataColumns As System.Windows.Forms.CheckedListBox
+    Public WithEvents frm2 As System.Windows.Forms.GroupBox
+    Friend WithEvents ButtonTest2 As System.Windows.Forms.Button
+    Friend WithEvents NumericUpDownRefreshRate As System.Windows.Forms.NumericUpDown
+    Friend WithEvents LabelRefreshRate As System.Windows.Forms.Label
+    Friend WithEvents RadioButtonCustomSQL As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonDataObjects As System.Windows.Forms.RadioButton
+    Friend WithEvents TextBoxCustomSQL As System.Windows.Forms.TextBox
+    Friend WithEvents ListBoxDataObjects As System.Windows.Forms.ListBox
+    Public WithEvents ButtonCancel As System.Windows.Forms.Button
+    Public WithEvents ButtonPrevious As System.Windows.Forms.Button
+    Public WithEvents ButtonNext As System.Windows.Forms.Button
+    Public WithEvents ButtonClose As System.Windows.Forms.Button
+    Friend WithEvents GroupBoxSecurity As System.Windows.Forms.GroupBox
+    Friend WithEvents TextBoxPassword As System.Windows.Forms.TextBox
+    Friend WithEvents LabelPassword As System.Windows.Forms.Label
+    Friend WithEvents TextBoxUsername As System.Windows.Forms.TextBox
+    Friend WithEvents LabelUsername As System.Windows.Forms.Label
+End Class
