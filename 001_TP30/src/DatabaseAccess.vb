@@ -435,9 +435,9 @@ Public Class DatabaseAccess
 
       'Try to open and close the database file
       Dim cn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-      cn.Type = TPConnection.enumConnectionTypes.ctDatabase
+      cn.Type = TPConnection.enumConnectionTypes.DatabaseTable
       With cn.Database
-        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.dtAccess
+        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
         .Access.File = Me.Database
         .Access.Username = Username
         .Access.Password = Password
@@ -466,9 +466,9 @@ Public Class DatabaseAccess
     Try
 
       Dim cn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-      cn.Type = TPConnection.enumConnectionTypes.ctDatabase
+      cn.Type = TPConnection.enumConnectionTypes.DatabaseTable
       With cn.Database
-        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.dtAccess
+        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
         .Access.File = Me.Database
         .Access.Username = Username
         .Access.Password = Password
@@ -476,10 +476,10 @@ Public Class DatabaseAccess
       End With
       Dim co As New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, cn)
 
-      co.Type = TPConnectionObject.enumConnectionTypes.coDatabase
+      co.Type = TPConnectionObject.enumConnectionTypes.Database
 
       With co.Database
-        .Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.dtAccess
+        .Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftAccess
         If RadioButtonDataObjects.Checked Then
           ' With TableDirect the selected name is opened as a table rather than run as SQL.
           .SQL = ListBoxDataObjects.SelectedItem
@@ -516,9 +516,9 @@ Public Class DatabaseAccess
       ListBoxDataObjects.Sorted = True
 
       Dim cn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-      cn.Type = TPConnection.enumConnectionTypes.ctDatabase
+      cn.Type = TPConnection.enumConnectionTypes.DatabaseTable
       With cn.Database
-        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.dtAccess
+        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
         .Access.File = Me.Database
         .Access.Username = Username
         .Access.Password = Password
@@ -565,9 +565,9 @@ Public Class DatabaseAccess
       Dim cn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
       Dim co As New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, cn)
 
-      cn.Type = TPConnection.enumConnectionTypes.ctDatabase
+      cn.Type = TPConnection.enumConnectionTypes.DatabaseTable
       With cn.Database
-        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.dtAccess
+        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
         .Access.File = Me.Database
         .Access.Username = Username
         .Access.Password = Password
@@ -575,9 +575,9 @@ Public Class DatabaseAccess
       End With
 
       With co
-        .Type = TPConnectionObject.enumConnectionTypes.coDatabase
+        .Type = TPConnectionObject.enumConnectionTypes.Database
         With .Database
-          .Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.dtAccess
+          .Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftAccess
           .ConnectionString = cn.Database.Access.ConnectionString
           If RadioButtonDataObjects.Checked Then
             .SQL = ListBoxDataObjects.SelectedItem
@@ -723,9 +723,9 @@ Public Class DatabaseAccess
     Try
 
       Dim cn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-      cn.Type = TPConnection.enumConnectionTypes.ctDatabase
+      cn.Type = TPConnection.enumConnectionTypes.DatabaseTable
       With cn.Database
-        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.dtAccess
+        .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
         .Access.File = Me.Database
         .Access.Username = Username
         .Access.Password = Password
@@ -734,9 +734,9 @@ Public Class DatabaseAccess
 
       Dim co As New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, cn)
 
-      co.Type = TPConnectionObject.enumConnectionTypes.coDatabase
+      co.Type = TPConnectionObject.enumConnectionTypes.Database
       With co.Database
-        .Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.dtAccess
+        .Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftAccess
         If RadioButtonDataObjects.Checked Then
           .SQL = ListBoxDataObjects.SelectedItem
           .TableDirect = True

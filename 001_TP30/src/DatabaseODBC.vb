@@ -354,7 +354,7 @@ Public Class DatabaseODBC
             ' Only the ODBC section is filled in. Its connection string supplies the DSN and
             ' credentials, and opening then closing proves both are accepted.
             With New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-                .Type = TPConnection.enumConnectionTypes.Database
+                .Type = TPConnection.enumConnectionTypes.DatabaseTable
                 .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                 .Database.ODBC.Server = Me.Server
                 .Database.ODBC.Username = Me.Username
@@ -377,7 +377,7 @@ Public Class DatabaseODBC
     Private Sub ButtonTest2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonTest2.Click
         Try
             Dim connection As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-            connection.Type = TPConnection.enumConnectionTypes.Database
+            connection.Type = TPConnection.enumConnectionTypes.DatabaseTable
             With connection
                 .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                 .Database.ODBC.Server = Me.Server
@@ -421,7 +421,7 @@ Public Class DatabaseODBC
             ListBoxDataObjects.Sorted = True
             Dim objectNames As List(Of String)
             With New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-                .Type = TPConnection.enumConnectionTypes.Database
+                .Type = TPConnection.enumConnectionTypes.DatabaseTable
                 .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                 .Database.ODBC.Server = Me.Server
                 .Database.ODBC.Username = Me.Username
@@ -573,7 +573,7 @@ Public Class DatabaseODBC
             ListBoxDataColumns.Sorted = True
             Dim connection As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, connection)
-                connection.Type = TPConnection.enumConnectionTypes.Database
+                connection.Type = TPConnection.enumConnectionTypes.DatabaseTable
                 With connection
                     .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                     .Database.ODBC.Server = Me.Server
@@ -704,7 +704,7 @@ Public Class DatabaseODBC
     Private Sub ButtonCustomFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCustomFilter.Click
         Try
             Dim connection As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-            connection.Type = TPConnection.enumConnectionTypes.Database
+            connection.Type = TPConnection.enumConnectionTypes.DatabaseTable
             With connection
                 .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                 .Database.ODBC.Server = Me.Server

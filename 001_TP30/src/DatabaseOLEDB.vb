@@ -402,16 +402,16 @@ Public Class DatabaseOLEDB
             Dim tpTestConnection As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             ' Set creator application
             With tpTestConnection
-                .Type = TPConnection.enumConnectionTypes.Database
-                .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.Database_OLEDB
+                .Type = TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                 .Database.OLEDB.Provider = Me.Provider
             End With
             ' Create temporary data object
             Dim TestConnectionObject As TPConnectionObject
             TestConnectionObject = New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpTestConnection)
             With TestConnectionObject
-                .Type = TPConnectionObject.enumConnectionTypes.Sync_Database
-                .Database.Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.Database_OLEDB
+                .Type = TPConnectionObject.enumConnectionTypes.Database
+                .Database.Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftOLEDB
                 If RadioButtonDataObjects.Checked Then
                     .Database.SQL = ListBoxDataObjects.SelectedItem
                     .Database.TableDirect = True
@@ -441,9 +441,9 @@ Public Class DatabaseOLEDB
             ListBoxDataObjects.Sorted = True
             Dim l As List(Of String)
             With New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-                .Type = TPConnection.enumConnectionTypes.Database
+                .Type = TPConnection.enumConnectionTypes.DatabaseTable
                 With .Database
-                    .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.Database_OLEDB
+                    .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                     .OLEDB.Provider = Me.Provider
                 End With
                 l = .DataObjects
@@ -495,16 +495,16 @@ Public Class DatabaseOLEDB
             Dim tpTestDataConnection As New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpSource)
             ' Set provider
             With tpSource
-                .Type = TPConnection.enumConnectionTypes.Database
+                .Type = TPConnection.enumConnectionTypes.DatabaseTable
                 With .Database
-                    .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.Database_OLEDB
+                    .Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                     .OLEDB.Provider = Me.Provider
                 End With
             End With
 
             With tpTestDataConnection
-                .Type = TPConnectionObject.enumConnectionTypes.Sync_Database
-                .Database.Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.Database_OLEDB
+                .Type = TPConnectionObject.enumConnectionTypes.Database
+                .Database.Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftOLEDB
                 .Database.ConnectionString = tpSource.Database.OLEDB.ConnectionString
                 If RadioButtonDataObjects.Checked Then
                     .Database.SQL = ListBoxDataObjects.SelectedItem
@@ -647,16 +647,16 @@ Public Class DatabaseOLEDB
             Dim tpTestConnection As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             ' Set creator application
             With tpTestConnection
-                .Type = TPConnection.enumConnectionTypes.Database
-                .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.Database_OLEDB
+                .Type = TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                 .Database.OLEDB.Provider = Me.Provider
             End With
             ' Create temporary data object
             Dim TestConnectionObject As TPConnectionObject
             TestConnectionObject = New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpTestConnection)
             With TestConnectionObject
-                .Type = TPConnectionObject.enumConnectionTypes.Sync_Database
-                .Database.Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.Database_OLEDB
+                .Type = TPConnectionObject.enumConnectionTypes.Database
+                .Database.Type = TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftOLEDB
                 If RadioButtonDataObjects.Checked Then
                     .Database.SQL = ListBoxDataObjects.SelectedItem
                     .Database.TableDirect = True

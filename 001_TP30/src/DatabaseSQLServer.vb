@@ -477,8 +477,8 @@ Public Class DatabaseSQLServer
             ' same string the ticker will use.
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
-                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
-                .Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                 .Database.SQLServer.Server = Me.Server
                 .Database.SQLServer.UseNTSecurity = Me.UseNTSecurity
                 .Database.SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -510,9 +510,9 @@ Public Class DatabaseSQLServer
         Try
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
-                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
+                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                 With conn.Database
-                    .Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                    .Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                     .SQLServer.Server = Me.Server
                     .SQLServer.UseNTSecurity = Me.UseNTSecurity
                     .SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -524,9 +524,9 @@ Public Class DatabaseSQLServer
 
             Dim connObject As New ValneRio.TickerPoint.Library.TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, conn)
             With connObject
-                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.TYPE_DATABASE
+                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Database
                 With .Database
-                    .Type = TickerPoint.Library.TPConnectionObject.DatabaseConnection.enumDatabaseType.SQL_SERVER
+                    .Type = TickerPoint.Library.TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftSQLServer
                     ' The test runs the chosen table or query. If neither option is checked, the
                     ' SQL text stays unset.
                     If RadioButtonDataObjects.Checked Then
@@ -566,8 +566,8 @@ Public Class DatabaseSQLServer
 
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
-                .Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
-                .Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                .Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                 .Database.SQLServer.Server = Me.Server
                 .Database.SQLServer.UseNTSecurity = Me.UseNTSecurity
                 .Database.SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -609,8 +609,8 @@ Public Class DatabaseSQLServer
 
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
-                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
-                .Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                 .Database.SQLServer.Server = Me.Server
                 .Database.SQLServer.UseNTSecurity = Me.UseNTSecurity
                 .Database.SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -655,8 +655,8 @@ Public Class DatabaseSQLServer
 
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
-                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
-                .Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                 .Database.SQLServer.Server = Me.Server
                 .Database.SQLServer.UseNTSecurity = Me.UseNTSecurity
                 .Database.SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -737,8 +737,8 @@ Public Class DatabaseSQLServer
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             Dim ConnObject As New ValneRio.TickerPoint.Library.TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, conn)
             With conn
-                .Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
-                .Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                .Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                .Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                 .Database.SQLServer.Server = Me.Server
                 .Database.SQLServer.UseNTSecurity = Me.UseNTSecurity
                 .Database.SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -747,8 +747,8 @@ Public Class DatabaseSQLServer
                 .Database.SQLServer.Database = Me.Database
             End With
             With ConnObject
-                .Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.TYPE_DATABASE
-                .Database.Type = ValneRio.TickerPoint.Library.TPConnectionObject.DatabaseConnection.enumDatabaseType.SQL_SERVER
+                .Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Database
+                .Database.Type = ValneRio.TickerPoint.Library.TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftSQLServer
                 .Database.ConnectionString = conn.Database.SQLServer.ConnectionString
                 If Me.RadioButtonDataObjects.Checked Then
                     .Database.SQL = CStr(Me.ListBoxDataObjects.SelectedItem)
@@ -918,9 +918,9 @@ Public Class DatabaseSQLServer
         Try
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
-                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.TYPE_DATABASE
+                .Type = TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                 With conn.Database
-                    .Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQL_SERVER
+                    .Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                     .SQLServer.Server = Me.Server
                     .SQLServer.UseNTSecurity = Me.UseNTSecurity
                     .SQLServer.UseUsernameAndPassword = Me.UseUsernameAndPassword
@@ -932,9 +932,9 @@ Public Class DatabaseSQLServer
 
             Dim connObject As New ValneRio.TickerPoint.Library.TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, conn)
             With connObject
-                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.TYPE_DATABASE
+                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Database
                 With .Database
-                    .Type = TickerPoint.Library.TPConnectionObject.DatabaseConnection.enumDatabaseType.SQL_SERVER
+                    .Type = TickerPoint.Library.TPConnectionObject.DatabaseConnection.enumDatabaseType.MicrosoftSQLServer
                     If RadioButtonDataObjects.Checked Then
                         .SQL = CStr(ListBoxDataObjects.SelectedItem)
                         .TableDirect = True

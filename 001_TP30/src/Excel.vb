@@ -315,11 +315,11 @@ Public Class Excel
         Try
             Me.Cursor = Cursors.WaitCursor
             Dim tpc As New TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-            tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.enumExcel
+            tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
             tpc.Excel.Filename = File
 
             With New TickerPoint.Library.TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpc)
-                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.enumData
+                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.ExcelSpreadSheet
                 .Excel.Filename = File
                 .Excel.Sheet = DataSheet
                 .Excel.Range = Range
@@ -349,7 +349,7 @@ Public Class Excel
             If ListBoxDataSheet.Tag <> File Then
                 ' Get datasheets
                 Dim tpc As New TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-                tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.enumExcel
+                tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                 tpc.Excel.Filename = File
                 Dim Connection As New OleDbConnection(tpc.Excel.ConnectionString())
                 Connection.Open()
@@ -407,10 +407,10 @@ Public Class Excel
             ' Connect to Excel file
             Dim tpc As New TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             Dim tpo As New TickerPoint.Library.TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpc)
-            tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.enumExcel
+            tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
             tpc.Excel.Filename = File
             With tpo
-                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.enumData
+                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.ExcelSpreadSheet
                 .Excel.Filename = Me.File
                 .Excel.Sheet = Me.DataSheet
                 .Excel.Range = Me.Range
@@ -558,11 +558,11 @@ Public Class Excel
     Private Sub ButtonCustomFilter_Click(sender As Object, e As EventArgs) Handles ButtonCustomFilter.Click
         Try
             Dim tpc As New TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-            tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.enumExcel
+            tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
             tpc.Excel.Filename = File
 
             With New TickerPoint.Library.TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpc)
-                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.enumData
+                .Type = TickerPoint.Library.TPConnectionObject.enumConnectionTypes.ExcelSpreadSheet
                 .Excel.Filename = File
                 .Excel.Sheet = DataSheet
                 .Excel.Range = Range

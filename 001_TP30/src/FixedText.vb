@@ -4,7 +4,7 @@ Public Class FixedText
     ''' Reads and writes the text box directly, so edits are returned even after Cancel; callers
     ''' check DialogResult before using it.
     ''' </summary>
-    Public Property [h] As String
+    Public Property FixedText As String
         Get
             Return TextBoxFixedText.Text
         End Get

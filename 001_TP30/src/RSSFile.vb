@@ -303,11 +303,11 @@ Public Class RSSFile
             PPLIB.Logging.LogMessageToFile("PopulateDataColumns 2 ")
 
             Dim tpco As New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpc)
-            tpc.Type = TPConnection.enumConnectionTypes.RSS
+            tpc.Type = TPConnection.enumConnectionTypes.RSSFeed
             PPLIB.Logging.LogMessageToFile("PopulateDataColumns 2 " & File)
             tpc.RSS.Filename = File
             With tpco
-                .Type = TPConnectionObject.enumConnectionTypes.RSS
+                .Type = TPConnectionObject.enumConnectionTypes.RSSFeed
                 .RSS.Filename = File
                 .RSS.DataTable = DataTable
 
@@ -448,11 +448,11 @@ Public Class RSSFile
 
         Try
             Dim tpc As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-            tpc.Type = TPConnection.enumConnectionTypes.RSS
+            tpc.Type = TPConnection.enumConnectionTypes.RSSFeed
             tpc.RSS.Filename = File
             Dim tpco As New TPConnectionObject(Globals.ThisAddIn.Application.ActivePresentation.FullName, tpc)
             With tpco
-                .Type = TPConnectionObject.enumConnectionTypes.RSS
+                .Type = TPConnectionObject.enumConnectionTypes.RSSFeed
                 .RSS.Filename = File
                 ' Same table name as the DataTable property.
                 .RSS.DataTable = "items"

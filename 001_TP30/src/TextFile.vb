@@ -295,7 +295,7 @@ Public Class TextFile
             ListBoxDataColumns.Sorted = True
             ' Needs an active presentation, whose full name keys the connection.
             Using TPConn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-                TPConn.Type = TPConnection.enumConnectionTypes.Textfile
+                TPConn.Type = TPConnection.enumConnectionTypes.TextFile
                 TPConn.Textfile.FileName = File
                 TPConn.Textfile.FirstRowFieldNames = FirstRowContainsFieldNames
                 TPConn.Textfile.Separator = Separator
@@ -397,7 +397,7 @@ Public Class TextFile
     Private Sub ButtonCustomFilter_Click(sender As Object, e As EventArgs) Handles ButtonCustomFilter.Click
         Try
             Using TPConn As New TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
-                TPConn.Type = TPConnection.enumConnectionTypes.Textfile
+                TPConn.Type = TPConnection.enumConnectionTypes.TextFile
                 TPConn.Textfile.FileName = File
                 TPConn.Textfile.FirstRowFieldNames = FirstRowContainsFieldNames
                 TPConn.Textfile.Separator = Separator

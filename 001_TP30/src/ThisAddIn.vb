@@ -11,6 +11,14 @@ Partial Public NotInheritable Class ThisAddIn
     ''' </summary>
     Private WithEvents _tmrAfterSlideShowBegin As System.Timers.Timer
     Private WithEvents _tmrSlideShowViewState As System.Timers.Timer
+    Private _wn As PowerPoint.SlideShowWindow
+    Private _TPRuntime As TPRuntime
+    Private _ListOfProcesses As List(Of Process)
+
+    ' Windows' user32: elsewhere the calls fail inside the callers' own error handling.
+    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
+    Private Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Integer
+    Private Declare Function ShowWindow Lib "user32" (ByVal hwnd As Integer, ByVal nCmdShow As Integer) As Integer
 
     Private Sub ThisAddIn_Startup() Handles Me.Startup
 
@@ -89,7 +97,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_NewPresentation(ByVal Pres As Microsoft.Office.Interop.PowerPoint.Presentation)
+    Private Sub Application_NewPresentation(ByVal Pres As Microsoft.Office.Interop.PowerPoint.Presentation) Handles Application.NewPresentation
 
         ' This is cleared first so a new presentation does not inherit the checkbox state of
         ' the previous one. It is only set again if some enabled ticker shape is hidden.
@@ -122,7 +130,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_PresentationOpen(ByVal Pres As PowerPoint.Presentation)
+    Private Sub Application_PresentationOpen(ByVal Pres As PowerPoint.Presentation) Handles Application.PresentationOpen
 
         Dim bTickerInfoSet As Boolean = False
         ' haal TPInfo uit bestand
@@ -164,7 +172,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_SlideShowBegin(ByVal Wn As PowerPoint.SlideShowWindow)
+    Private Sub Application_SlideShowBegin(ByVal Wn As PowerPoint.SlideShowWindow) Handles Application.SlideShowBegin
 
         Try
             PPLIB.Logging.LogMessageToFile("Slideshow begin of " & Wn.Presentation.FullName)
@@ -215,7 +223,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_SlideShowEnd(ByVal Pres As PowerPoint.Presentation)
+    Private Sub Application_SlideShowEnd(ByVal Pres As PowerPoint.Presentation) Handles Application.SlideShowEnd
 
         ' Errors are ignored here so that a failing log write or runtime stop still lets the
         ' view-state timer be stopped.
@@ -234,7 +242,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_SlideShowNextSlide(ByVal Wn As PowerPoint.SlideShowWindow)
+    Private Sub Application_SlideShowNextSlide(ByVal Wn As PowerPoint.SlideShowWindow) Handles Application.SlideShowNextSlide
 
         Try
             ' _TPRuntime is Nothing before the first licensed show, and any error is dropped
@@ -247,7 +255,7 @@ Partial Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_WindowSelectionChange(ByVal Sel As PowerPoint.Selection)
+    Private Sub Application_WindowSelectionChange(ByVal Sel As PowerPoint.Selection) Handles Application.WindowSelectionChange
 
         Select Case Globals.ThisAddIn.Application.ActiveWindow.ActivePane.ViewType
 
@@ -398,10 +406,10 @@ Partial Public NotInheritable Class ThisAddIn
                                 Case ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                                     .ToggleButtonODBC.Checked = True
 
-                                Case ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.OLEDB
+                                Case ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                                     .ToggleButtonOLEDB.Checked = True
 
-                                Case ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQLServer
+                                Case ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                                     .ToggleButtonMicrosoftSQLServer.Checked = True
 
                             End Select
@@ -416,7 +424,7 @@ Partial Public NotInheritable Class ThisAddIn
                     Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.XML
                         Globals.Ribbons.Ribbon1.ToggleButtonXML.Checked = True
 
-                    Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.RSS
+                    Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.RSSFeed
                         Globals.Ribbons.Ribbon1.ToggleButtonRSS.Checked = True
 
                     Case Else

@@ -4,6 +4,15 @@ Imports Microsoft.Office.Tools.Ribbon
 
 Partial Public Class RibbonTP
 
+    ''' <summary>The add-in, handed over by CustomizeRibbon; the source buttons call back through it.</summary>
+    Friend Property EventHandler As Global.TP30.ThisAddIn
+
+    ''' <summary>The running add-in, whose Application is PowerPoint.</summary>
+    Private ReadOnly Property ThisAddIn As Global.TP30.ThisAddIn
+        Get
+            Return Globals.ThisAddIn
+        End Get
+    End Property
 
     ''' <summary>
     ''' Turns the selected shape into a fixed-text ticker. Nothing is stored unless a qualifying
@@ -122,8 +131,8 @@ Partial Public Class RibbonTP
                     Dim tpconTemp As New ValneRio.TickerPoint.Library.TPConnection(ThisAddIn.Application.ActivePresentation.FullName)
                     Dim tpconobjTemp As New ValneRio.TickerPoint.Library.TPConnectionObject(ThisAddIn.Application.ActivePresentation.FullName, tpconTemp)
 
-                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Database
-                    tpconTemp.Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.Microsoft_Access
+                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                    tpconTemp.Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
                     tpconTemp.Database.Access.File = Access.Database
                     tpconTemp.Database.Access.Username = Access.Username
                     tpconTemp.Database.Access.Password = Access.Password
@@ -216,7 +225,7 @@ Partial Public Class RibbonTP
                     Dim tpconTemp As New ValneRio.TickerPoint.Library.TPConnection(ThisAddIn.Application.ActivePresentation.FullName)
                     Dim tpconobjTemp As New ValneRio.TickerPoint.Library.TPConnectionObject(ThisAddIn.Application.ActivePresentation.FullName, tpconTemp)
 
-                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                     tpconTemp.Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                     tpconTemp.Database.SQLServer.Server = tpSQL.Server
                     tpconTemp.Database.SQLServer.UseNTSecurity = tpSQL.UseNTSecurity
@@ -259,9 +268,9 @@ Partial Public Class RibbonTP
         Dim tpOld As New TPProperties(ThisAddIn.Application.ActivePresentation, shpOld)
 
         Select Case tpOld.Connection.Type
-            Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+            Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
 
-            Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Excel
+            Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
 
             Case ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
 
@@ -315,11 +324,11 @@ Partial Public Class RibbonTP
                     Dim tpconTemp As New ValneRio.TickerPoint.Library.TPConnection(ThisAddIn.Application.ActivePresentation.FullName)
                     Dim tpconobjTemp As New ValneRio.TickerPoint.Library.TPConnectionObject(ThisAddIn.Application.ActivePresentation.FullName, tpconTemp)
 
-                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Excel
+                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                     ' The file name is written to both the connection and the connection object.
                     tpconTemp.Excel.Filename = tpExcel.File
 
-                    tpconobjTemp.Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Excel
+                    tpconobjTemp.Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.ExcelSpreadSheet
                     tpconobjTemp.Excel.Filename = tpExcel.File
                     tpconobjTemp.Excel.Sheet = tpExcel.DataSheet
                     tpconobjTemp.Excel.Range = tpExcel.Range
@@ -512,10 +521,10 @@ Partial Public Class RibbonTP
                     Dim tpconTemp As New ValneRio.TickerPoint.Library.TPConnection(ThisAddIn.Application.ActivePresentation.FullName)
                     Dim tpconobjTemp As New ValneRio.TickerPoint.Library.TPConnectionObject(ThisAddIn.Application.ActivePresentation.FullName, tpconTemp)
 
-                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.RSS
+                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.RSSFeed
                     tpconTemp.RSS.Filename = tpRSS.File
 
-                    tpconobjTemp.Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.RSS
+                    tpconobjTemp.Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.RSSFeed
                     tpconobjTemp.RSS.Filename = tpRSS.File
                     tpconobjTemp.RSS.DataTable = tpRSS.DataTable
                     tpconobjTemp.RSS.RefreshRate = tpRSS.RefreshRate
@@ -582,8 +591,8 @@ Partial Public Class RibbonTP
                     Dim tpconTemp As New ValneRio.TickerPoint.Library.TPConnection(ThisAddIn.Application.ActivePresentation.FullName)
                     Dim tpconobjTemp As New ValneRio.TickerPoint.Library.TPConnectionObject(ThisAddIn.Application.ActivePresentation.FullName, tpconTemp)
 
-                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Database
-                    tpconTemp.Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.Microsoft_OLEDB
+                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
+                    tpconTemp.Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                     tpconTemp.Database.OLEDB.Provider = tpOLEDB.Provider
 
                     tpconobjTemp.Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Database
@@ -663,7 +672,7 @@ Partial Public Class RibbonTP
                     Dim tpconTemp As New ValneRio.TickerPoint.Library.TPConnection(ThisAddIn.Application.ActivePresentation.FullName)
                     Dim tpconobjTemp As New ValneRio.TickerPoint.Library.TPConnectionObject(ThisAddIn.Application.ActivePresentation.FullName, tpconTemp)
 
-                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                    tpconTemp.Type = ValneRio.TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                     tpconTemp.Database.Type = ValneRio.TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                     tpconTemp.Database.ODBC.Server = tpODBC.Server
                     tpconTemp.Database.ODBC.Username = tpODBC.Username

@@ -122,11 +122,11 @@ Class Application
                             End Try
 
                             Select Case .Type
-                                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Textfile
+                                Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
 
-                                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                                Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
 
-                                Case TickerPoint.Library.TPConnection.enumConnectionTypes.SQL
+                                Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                                     .KeepAlive = True
                             End Select
 
@@ -211,10 +211,10 @@ Class Application
                             .DataTable = sp.ConnectionObject.Datatable
                             .KeepAlive = sp.ConnectionObject.KeepAlive
                             Select Case .Type
-                                Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.SQL
+                                Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Database
                                     .KeepAlive = True
 
-                                Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.RSS
+                                Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.RSSFeed
                                     .KeepAlive = True
 
                                 Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.XML

@@ -69,20 +69,20 @@ Public Class TPProperties
                     _conn.Number = "1"
                     _conn.Type = pparts(0)
                     Select Case _conn.Type
-                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.Text
+                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.FixedText
                             _conn.FixedText = pparts(1)
-                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                             _conn.Database.Type = CInt(pparts(1))
                             Select Case _conn.Database.Type
-                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MSAccess
-                                    _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MSAccess
+                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
+                                    _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
                                     _conn.Database.Access.File = pparts(2)
                                     _conn.Database.Access.Username = pparts(3)
                                     _conn.Database.Access.Password = pparts(4)
                                     _conn.Database.Access.WorkgroupFile = pparts(5)
                                     _conn.CustomFilter = pparts(6)
-                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQLServer
-                                    _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQLServer
+                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
+                                    _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                                     _conn.Database.SQLServer.Server = pparts(2)
                                     _conn.Database.SQLServer.UseNTSecurity = pparts(3)
                                     _conn.Database.SQLServer.UseUsernameAndPassword = pparts(4)
@@ -90,8 +90,8 @@ Public Class TPProperties
                                     _conn.Database.SQLServer.Password = pparts(6)
                                     _conn.Database.SQLServer.Database = pparts(7)
                                     _conn.CustomFilter = pparts(8)
-                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.OLEDB
-                                    _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.OLEDB
+                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
+                                    _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                                     _conn.Database.OLEDB.Provider = pparts(2)
                                     _conn.CustomFilter = pparts(3)
                                 Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
@@ -101,12 +101,12 @@ Public Class TPProperties
                                     _conn.Database.ODBC.Password = pparts(4)
                                     _conn.CustomFilter = pparts(5)
                             End Select
-                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelFile
+                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                             Dim conn2 As TickerPoint.Library.TPConnection.ExcelConnection = _conn.NewExcelConnection
                             conn2.Filename = pparts(1)
                             _conn.CustomFilter = pparts(2)
                             _conn.Excel = conn2
-                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.Textfile
+                        Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                             Dim conn2 As TickerPoint.Library.TPConnection.TextFileConnection = _conn.NewTextFileConnection
                             conn2.Description = pparts(1)
                             conn2.FileName = pparts(2)
@@ -142,11 +142,11 @@ Public Class TPProperties
                         Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.Database
                             _connobj.Database.Type = _conn.Database.Type
                             Select Case _conn.Database.Type
-                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MSAccess
+                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
                                     _connobj.Database.ConnectionString = _conn.Database.Access.ConnectionString
-                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQLServer
+                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                                     _connobj.Database.ConnectionString = _conn.Database.SQLServer.ConnectionString
-                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.OLEDB
+                                Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                                     _connobj.Database.ConnectionString = _conn.Database.OLEDB.ConnectionString
                                 Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                                     _connobj.Database.ConnectionString = _conn.Database.ODBC.ConnectionString
@@ -156,7 +156,7 @@ Public Class TPProperties
                             _connobj.Database.RefreshRate = CDbl(pparts(5))
                             Dim columnparts() As String = Split(pparts(6), "|")
                             _connobj.Database.Columns = columnparts.ToList
-                        Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.ExcelFile
+                        Case TickerPoint.Library.TPConnectionObject.enumConnectionTypes.ExcelSpreadSheet
                             _connobj.Excel.Filename = _conn.Excel.Filename
                             _connobj.Excel.Sheet = pparts(3)
                             _connobj.Excel.Range = pparts(4)
@@ -376,10 +376,10 @@ Public Class TPProperties
         If Not _conn Is Nothing AndAlso Not _connobj Is Nothing AndAlso Not _connobj.ConnectionNumber Is Nothing Then
             'Unterscheidung....
             Select Case _conn.Type
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                     _connobj.Database.OpenData()
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelFile
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Textfile
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                 Case TickerPoint.Library.TPConnection.enumConnectionTypes.XML
                 Case TickerPoint.Library.TPConnection.enumConnectionTypes.RSSFeed
             End Select
@@ -389,7 +389,7 @@ Public Class TPProperties
         If Not _conn Is Nothing Then
             'Unterscheidung...
             Select Case _conn.Type
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                     If Not _connobj.Database Is Nothing AndAlso Not _connobj.DataTable Is Nothing Then
                         'DataTable abgleichen, dann wieder Liste zurückgeben...
                         Dim colname As New List(Of String)
@@ -398,8 +398,8 @@ Public Class TPProperties
                         Next
                         Return colname
                     End If
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelFile
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Textfile
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                 Case TickerPoint.Library.TPConnection.enumConnectionTypes.XML
                 Case TickerPoint.Library.TPConnection.enumConnectionTypes.RSSFeed
             End Select
@@ -422,18 +422,18 @@ Public Class TPProperties
         Dim columnstring As String = ""
         connstring = CInt(conn.Type)
         Select Case conn.Type
-            Case TickerPoint.Library.TPConnection.enumConnectionTypes.Text
+            Case TickerPoint.Library.TPConnection.enumConnectionTypes.FixedText
                 connstring += ccSeparator + conn.FixedText
-            Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+            Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                 connstring += ccSeparator & CInt(conn.Database.Type)
                 Select Case conn.Database.Type
-                    Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MSAccess
+                    Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
                         connstring += ccSeparator + conn.Database.Access.File
                         connstring += ccSeparator + conn.Database.Access.Username
                         connstring += ccSeparator + conn.Database.Access.Password
                         connstring += ccSeparator + conn.Database.Access.WorkgroupFile
                         connstring += ccSeparator + conn.CustomFilter
-                    Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.SQLServer
+                    Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                         connstring += ccSeparator + conn.Database.SQLServer.Server
                         connstring += ccSeparator & CInt(conn.Database.SQLServer.UseNTSecurity)
                         connstring += ccSeparator & CInt(conn.Database.SQLServer.UseUsernameAndPassword)
@@ -441,7 +441,7 @@ Public Class TPProperties
                         connstring += ccSeparator + conn.Database.SQLServer.Password
                         connstring += ccSeparator + conn.Database.SQLServer.Database
                         connstring += ccSeparator + conn.CustomFilter
-                    Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.OLEDB
+                    Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                         connstring += ccSeparator + conn.Database.OLEDB.Provider
                         connstring += ccSeparator + conn.CustomFilter
                     Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
@@ -450,10 +450,10 @@ Public Class TPProperties
                         connstring += ccSeparator + conn.Database.ODBC.Password
                         connstring += ccSeparator + conn.CustomFilter
                 End Select
-            Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelFile
+            Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                 connstring += ccSeparator + conn.Excel.Filename
                 connstring += ccSeparator + conn.CustomFilter
-            Case TickerPoint.Library.TPConnection.enumConnectionTypes.Textfile
+            Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                 connstring += ccSeparator + conn.Textfile.Description
                 connstring += ccSeparator + conn.Textfile.FileName
                 connstring += ccSeparator & CInt(conn.Textfile.FirstRowFieldNames)
@@ -493,7 +493,7 @@ Public Class TPProperties
         connstring += ccSeparator + connobj.Description
         connstring += ccSeparator & CInt(connobj.Type)
         Select Case conn.Type
-            Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+            Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                 connstring += ccSeparator + connobj.Database.SQL
                 connstring += ccSeparator & CInt(connobj.Database.TableDirect)
                 connstring += ccSeparator & connobj.Database.RefreshRate
@@ -506,7 +506,7 @@ Public Class TPProperties
                 Next
                 connstring += ccSeparator + columnstring
                 tags.Add(ccConnectionObjectPrefix, connstring)
-            Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelFile
+            Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                 connstring += ccSeparator + connobj.Excel.Sheet
                 connstring += ccSeparator + connobj.Excel.Range
                 connstring += ccSeparator & CInt(connobj.Excel.FirstRowFieldNames)
@@ -611,13 +611,13 @@ Public Class TPProperties
         Try
             Dim text As String = ""
             Select Case _conn.Type
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Text
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.FixedText
                     text = _conn.FixedText
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Database
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                     text = _connobj.ToTicker(_ColumnSeparator, _ArticleSeparator, _connobj.Database.Columns, _conn.CustomFilter)
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelFile
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                     text = _connobj.ToTicker(_ColumnSeparator, _ArticleSeparator, _connobj.Excel.Columns, _conn.CustomFilter)
-                Case TickerPoint.Library.TPConnection.enumConnectionTypes.Textfile
+                Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                     text = _conn.ToTicker(_ColumnSeparator, _ArticleSeparator, _conn.Textfile.Columns, _conn.CustomFilter)
                 Case TickerPoint.Library.TPConnection.enumConnectionTypes.XML
                     text = _connobj.ToTicker(_ColumnSeparator, _ArticleSeparator, _connobj.XML.Columns, _conn.CustomFilter)
