@@ -402,13 +402,6 @@ Public Class TextFile
                 TPConn.Textfile.FirstRowFieldNames = FirstRowContainsFieldNames
                 TPConn.Textfile.Separator = Separator
                 TPConn.Textfile.OpenData()
-                For Each Column As DataColumn In TPConn.DataTable.Columns
-                    ListBoxDataColumns.Items.Add(Column.ColumnName)
-                Next Column
-                If ListBoxDataColumns.Items.Count > 0 Then
-                    ListBoxDataColumns.SelectedIndex = 0
-                End If
-                TPConn.Textfile.OpenData()
                 ' The result is discarded; the test only proves the filter expression evaluates
                 ' against the loaded table.
                 TPConn.DataTable.Select(TextBoxCustomFilter.Text)
