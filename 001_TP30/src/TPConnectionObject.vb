@@ -141,7 +141,7 @@ Namespace Global.ValneRio.TickerPoint.Library
         End Class
 
         Public Class XMLConnection
-            Private ReadOnly _owner As TPConnectionObject
+            Protected ReadOnly Owner As TPConnectionObject
             Public Property Filename As String = ""
             ''' <summary>The name of the table read from the file.</summary>
             Public Property DataTable As String = ""
@@ -149,28 +149,25 @@ Namespace Global.ValneRio.TickerPoint.Library
             Public Property Columns As New List(Of String)
 
             Friend Sub New(owner As TPConnectionObject)
-                _owner = owner
+                Me.Owner = owner
             End Sub
 
-            Public Sub OpenData()
-                _owner.Fill(Global.TP30.Database.OpenXMLFile(Filename, DataTable))
+            Public Overridable Sub OpenData()
+                Owner.Fill(Global.TP30.Database.OpenXMLFile(Filename, DataTable))
             End Sub
         End Class
 
+        ''' <summary>An RSS feed, read as the table "items".</summary>
         Public Class RSSConnection
-            Private ReadOnly _owner As TPConnectionObject
-            Public Property Filename As String = ""
-            ''' <summary>The feed's table: "items".</summary>
-            Public Property DataTable As String = "items"
-            Public Property RefreshRate As Double
-            Public Property Columns As New List(Of String)
+            Inherits XMLConnection
 
             Friend Sub New(owner As TPConnectionObject)
-                _owner = owner
+                MyBase.New(owner)
+                DataTable = "items"
             End Sub
 
-            Public Sub OpenData()
-                _owner.Fill(Global.TP30.Database.OpenRSS(Filename, DataTable))
+            Public Overrides Sub OpenData()
+                Owner.Fill(Global.TP30.Database.OpenRSS(Filename, DataTable))
             End Sub
         End Class
 

@@ -162,14 +162,9 @@ Namespace Microsoft.Office.Tools.Ribbon
         End Sub
     End Class
 
+    ''' <summary>Clicked like a toggle button: Checked flips, then Click.</summary>
     Public Class RibbonCheckBox
-        Inherits RibbonControl
-        Public Property Checked As Boolean
-        Public Event Click As RibbonControlEventHandler
-        Public Sub PerformClick()
-            Checked = Not Checked
-            RaiseEvent Click(Me, New RibbonControlEventArgs(Me))
-        End Sub
+        Inherits RibbonToggleButton
     End Class
 
     Public Class RibbonEditBox

@@ -98,7 +98,6 @@ Module Program
         For Each c As RibbonComponent In Controls()
             Dim value As String = ""
             If TypeOf c Is RibbonToggleButton Then value = " checked=" & CType(c, RibbonToggleButton).Checked
-            If TypeOf c Is RibbonCheckBox Then value = " checked=" & CType(c, RibbonCheckBox).Checked
             If TypeOf c Is RibbonEditBox Then value = " text=""" & CType(c, RibbonEditBox).Text & """"
             If TypeOf c Is RibbonDropDown Then value = " selected=" & CType(c, RibbonDropDown).SelectedItem?.Label
             lines.Add(String.Format("control {0}: label=""{1}"" enabled={2}{3}", c.Name, c.Label, c.Enabled, value))
