@@ -49,24 +49,14 @@ Public Module Host
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
-    Public ReadOnly Property Ribbon As RibbonBase
-        Get
-            Return _ribbon
-        End Get
-    End Property
-
     ''' <summary>A new active presentation: a master with a title and a text box, a layout with a text box.</summary>
-    Public Function OpenPresentation(Optional raiseOpen As Boolean = False) As PowerPoint.Presentation
+    Public Function OpenPresentation() As PowerPoint.Presentation
         Dim pres As New PowerPoint.Presentation(App, IO.Path.Combine(IO.Path.GetTempPath(), "Test.pptx"))
         pres.SlideMaster.Shapes.AddPlaceholder("Title 1", PowerPoint.PpPlaceholderType.ppPlaceholderTitle, 40, 20, 880, 80)
         pres.SlideMaster.Shapes.AddPlaceholder("Body 2", PowerPoint.PpPlaceholderType.ppPlaceholderBody, 40, 120, 880, 300)
         pres.SlideMaster.Shapes.AddTextbox("TextBox 3", 100, 480, 760, 40).TextFrame.TextRange.Text = "Footer"
         pres.SlideMaster.CustomLayouts.Add("Title Slide").Shapes.AddTextbox("TextBox 4", 0, 440, 960, 30)
-        If raiseOpen Then
-            App.RaisePresentationOpen(pres)
-        Else
-            App.ActivePresentation = pres
-        End If
+        App.ActivePresentation = pres
         App.ActiveWindow.ActivePane.ViewType = PowerPoint.PpViewType.ppViewSlideMaster
         Return pres
     End Function
