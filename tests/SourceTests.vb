@@ -9,7 +9,7 @@ Public Class SourceTests
     <Fact>
     Public Sub TextFile_DialogRules_AndTheTickerFollowsTheChosenColumnOrder()
         OpenPresentation()
-        Dim file As String = TempFile("weather.csv", "City,Sky,Degrees" & vbCr & "Rome,Sun,24" & vbCr & "Oslo,Rain,9")
+        Dim file As String = TempFile("weather.csv", "City,Sky,Degrees" & vbCrLf & "Rome,Sun,24" & vbCrLf & "Oslo,Rain,9")
         Dim nextWhenMissing As Boolean, nextWhenFound As Boolean, columns As String() = Nothing
         Dim filterMessage As Integer
         SelectShape("TextBox 3")
@@ -30,7 +30,7 @@ Public Class SourceTests
                 list.SetItemChecked(list.Items.IndexOf("Sky"), True)
                 Press(f, "ButtonNext")
                 Find(Of CheckBox)(f, "CheckBoxCustomFilter").Checked = True
-                Find(Of TextBox)(f, "TextBoxCustomFilter").Text = "Degrees > 10"
+                Find(Of TextBox)(f, "TextBoxCustomFilter").Text = "City = 'Rome'"
                 AnswerMessage()
                 filterMessage = Messages.Count
                 Press(f, "ButtonCustomFilter")

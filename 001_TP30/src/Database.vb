@@ -140,7 +140,7 @@ Module Database
          ' String.Split always returns at least one element, so the Count check below always
          ' passes. An empty file without header names yields column F1 and one row holding an
          ' empty string.
-         filecontent = streamrd.ReadToEnd().Split(vbCr)
+         filecontent = streamrd.ReadToEnd().Split(New String() {vbCrLf, vbLf, vbCr}, StringSplitOptions.None)
          stream.Close()
          streamrd.Close()
 
