@@ -38,6 +38,9 @@ Public Class SourceTests
                 Dim order As ListBox = Find(Of ListBox)(f, "ListBoxSortedDataColumns")
                 order.SelectedItem = "City"
                 Press(f, "btnDown")
+                ' City stays selected: up, then down again.
+                Press(f, "btnUp")
+                Press(f, "btnDown")
                 Press(f, "ButtonClose")
             End Sub))
         Assert.False(nextWhenMissing)

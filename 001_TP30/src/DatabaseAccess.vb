@@ -658,10 +658,10 @@ Public Class DatabaseAccess
     With ListBoxSortedDataColumns
       If .SelectedIndex > 0 Then
         insel = .SelectedIndex - 1
-        ' The insert pushes the selected original one place down, so the RemoveAt below drops the
-        ' original. Example: [A,B,C] with B at 1 gives [B,A,B,C], then [B,A,C] with 0 selected.
+        ' The insert pushes the selected original one place down, to insel + 2, where RemoveAt
+        ' drops it. Example: [A,B,C] with B at 1 gives [B,A,B,C], then [B,A,C] with 0 selected.
         .Items.Insert(insel, .SelectedItem)
-        .Items.RemoveAt(.SelectedIndex)
+        .Items.RemoveAt(insel + 2)
         .SelectedIndex = insel
       End If
       SetControls() 'Enable/disable buttons

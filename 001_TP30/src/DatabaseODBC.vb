@@ -652,7 +652,7 @@ Public Class DatabaseODBC
             If .SelectedIndex > 0 Then
                 Dim i As Integer = .SelectedIndex - 1
                 .Items.Insert(i, .SelectedItem)
-                .Items.RemoveAt(.SelectedIndex)
+                .Items.RemoveAt(i + 2)
                 .SelectedIndex = i
             End If
             SetControls()

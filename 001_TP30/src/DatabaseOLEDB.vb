@@ -591,11 +591,11 @@ Public Class DatabaseOLEDB
         With Me.ListBoxSortedDataColumns
             If .SelectedIndex > 0 Then
                 Dim newIndex As Integer = .SelectedIndex - 1
-                ' The copy goes in before the selected item, so the selection shifts to the
-                ' original, which RemoveAt then drops. Example: A, B, C with C at 2 becomes A, C,
-                ' B, C with the selection at 3, then A, C, B with C selected at 1.
+                ' The copy goes in before the selected item, which moves the original to
+                ' newIndex + 2, where RemoveAt drops it. Example: A, B, C with C at 2 becomes A, C,
+                ' B, C with the original at 3, then A, C, B with C selected at 1.
                 .Items.Insert(newIndex, .SelectedItem)
-                .Items.RemoveAt(.SelectedIndex)
+                .Items.RemoveAt(newIndex + 2)
                 .SelectedIndex = newIndex
             End If
             SetControls()

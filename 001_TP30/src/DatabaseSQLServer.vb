@@ -846,9 +846,9 @@ Public Class DatabaseSQLServer
             If .SelectedIndex > 0 Then
                 Dim newIndex As Integer = .SelectedIndex - 1
                 .Items.Insert(newIndex, .SelectedItem)
-                ' RemoveAt reads SelectedIndex after the insert, so it has to point at the
-                ' original item, which now sits one place lower than before the insert.
-                .Items.RemoveAt(.SelectedIndex)
+                ' The original item now sits one place lower than before the insert, at
+                ' newIndex + 2.
+                .Items.RemoveAt(newIndex + 2)
                 .SelectedIndex = newIndex
             End If
 

@@ -497,7 +497,7 @@ Public Class Excel
                 ' is removed. For example, A,B,C with B selected becomes B,A,B,C and then B,A,C,
                 ' with index 0 selected.
                 .Items.Insert(intInsert, .SelectedItem)
-                .Items.RemoveAt(.SelectedIndex)
+                .Items.RemoveAt(intInsert + 2)
                 .SelectedIndex = intInsert
             End If
             SetControls()

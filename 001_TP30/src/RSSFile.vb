@@ -391,7 +391,7 @@ Public Class RSSFile
             If .SelectedIndex > 0 Then
                 Dim newIndex As Integer = .SelectedIndex - 1
                 .Items.Insert(newIndex, .SelectedItem)
-                .Items.RemoveAt(.SelectedIndex)
+                .Items.RemoveAt(newIndex + 2)
                 .SelectedIndex = newIndex
             End If
             SetControls()

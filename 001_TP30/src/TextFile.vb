@@ -354,7 +354,7 @@ Public Class TextFile
             If .SelectedIndex > 0 Then
                 Dim i As Integer = .SelectedIndex - 1
                 .Items.Insert(i, .SelectedItem)
-                .Items.RemoveAt(.SelectedIndex)
+                .Items.RemoveAt(i + 2)
                 .SelectedIndex = i
             End If
             SetControls()

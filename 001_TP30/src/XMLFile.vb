@@ -419,10 +419,9 @@ Public Class XMLFile
             If .SelectedIndex > 0 Then
                 Dim i As Integer = .SelectedIndex - 1
                 ' Example: [A,B,C] with C selected. Inserting a copy at 1 gives [A,C,B,C], and the
-                ' selection follows the original to index 3. It is removed and the copy at 1 is
-                ' selected.
+                ' original moves to index 3. It is removed and the copy at 1 is selected.
                 .Items.Insert(i, .SelectedItem)
-                .Items.RemoveAt(.SelectedIndex)
+                .Items.RemoveAt(i + 2)
                 .SelectedIndex = i
             End If
             SetControls()
