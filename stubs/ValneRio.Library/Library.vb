@@ -58,6 +58,7 @@ Public Class Licensing
 
     ''' <summary>A modal about box on the caller's window rectangle.</summary>
     Public Sub ShowAbout(left As Single, top As Single, width As Single, height As Single, language As String, productName As String, productLongName As String, aboutImage As System.Drawing.Image, disableOrderButton As Boolean, disableActivateButton As Boolean, disableUnlockButton As Boolean, showOnStartup As Boolean, copyright As String)
+        If String.IsNullOrEmpty(productName) Then productName = Me.ProductName & " " & ProductVersion
         Using f As New Form With {.Text = "About " & productName, .StartPosition = FormStartPosition.Manual, .FormBorderStyle = FormBorderStyle.FixedDialog}
             f.SetBounds(CInt(left + (width - 360) / 2), CInt(top + (height - 160) / 2), 360, 160)
             f.Controls.Add(New Label With {.Text = productName & Environment.NewLine & productLongName & Environment.NewLine & copyright, .Dock = DockStyle.Fill})
