@@ -68,6 +68,11 @@ Public Class SourceTests
         Dim sh As PowerPoint.Shape = Shape("TextBox 4")
         Assert.Equal("Beta", sh.TextFrame.TextRange.Text)
         Assert.Equal("5" & vbLf & file & vbLf & "source = 'B'", Tag(sh, "VALNERIO TICKERPOINT CONNECTION"))
+        ' Changed into a fixed-text ticker, the shape keeps no XML part.
+        AddInTests.FixedTextTicker("TextBox 4", "Quiet day")
+        SelectShape("TextBox 4")
+        Assert.Equal("Quiet day", sh.TextFrame.TextRange.Text)
+        Assert.True(Control(Of RibbonToggleButton)("ToggleButtonFixedText").Checked)
     End Sub
 
     <Fact>

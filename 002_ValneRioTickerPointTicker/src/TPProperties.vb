@@ -489,6 +489,7 @@ Public Class TPProperties
         Dim tags As Microsoft.Office.Interop.PowerPoint.Tags = _shape.Tags
         Dim connstring As String = ""
         Dim columnstring As String = ""
+        tags.Delete(ccConnectionObjectPrefix)
         connstring = connobj.ConnectionNumber
         connstring += ccSeparator + connobj.Description
         connstring += ccSeparator & CInt(connobj.Type)
