@@ -74,7 +74,7 @@ Public Class AddInTests
     <Fact>
     Public Sub Options_AreStoredOnTheShapeAndUsedByTheTickerText()
         OpenPresentation()
-        Dim rows As String = TempFile("news.txt", "Title,Place" & vbCr & "Sun,Rome" & vbCr & "Rain,Oslo")
+        Dim rows As String = TempFile("news.txt", "Title,Place" & vbCr & "Sun,Rome" & vbCr & "Rain,Oslo" & vbCr)
         TextFileTicker("TextBox 3", rows, {"Title", "Place"})
         Dim sh As PowerPoint.Shape = Shape("TextBox 3")
         Ui(Sub()

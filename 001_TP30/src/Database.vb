@@ -137,10 +137,9 @@ Module Database
          Dim streamrd As IO.StreamReader = New IO.StreamReader(stream)
          Dim FieldCount As Double
 
-         ' String.Split always returns at least one element, so the Count check below always
-         ' passes. An empty file without header names yields column F1 and one row holding an
-         ' empty string.
-         filecontent = streamrd.ReadToEnd().Split(New String() {vbCrLf, vbLf, vbCr}, StringSplitOptions.None)
+         ' Empty lines, such as the one after a final line end, are dropped, so an empty file
+         ' gives no rows.
+         filecontent = streamrd.ReadToEnd().Split(New String() {vbCrLf, vbLf, vbCr}, StringSplitOptions.RemoveEmptyEntries)
          stream.Close()
          streamrd.Close()
 
