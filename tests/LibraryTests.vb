@@ -61,7 +61,7 @@ Public Class LibraryTests
         Dim conn As New TPConnection(pres.FullName)
         Dim obj As New TPConnectionObject(pres.FullName, conn)
         Dim columns As New List(Of String) From {"b", "a"}
-        conn.CustomFilter = "a > 1"
+        conn.CustomFilter = "a > 1" & vbCrLf & "or a < 0"
         Select Case source
             Case "FixedText"
                 conn.Type = TPConnection.enumConnectionTypes.FixedText
@@ -110,10 +110,10 @@ Public Class LibraryTests
                         conn.Database.Type = TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                         conn.Database.ODBC.Server = "NewsDSN"
                         conn.Database.ODBC.Username = "u"
-                        conn.Database.ODBC.Password = "p"
+                        conn.Database.ODBC.Password = "secret-pw"
                 End Select
                 obj.Database.Type = conn.Database.Type
-                obj.Database.SQL = "news"
+                obj.Database.SQL = "SELECT *" & vbCrLf & "FROM news"
                 obj.Database.TableDirect = True
                 obj.Database.RefreshRate = 30
                 obj.Database.Columns = columns
@@ -121,10 +121,11 @@ Public Class LibraryTests
         Dim writer As New TP30.TPProperties(pres, sh)
         writer.WriteTags(conn, obj)
 
+        Assert.DoesNotContain("secret-pw", Tag(sh, "VALNERIO TICKERPOINT CONNECTION"))
         Dim read As New TP30.TPProperties(pres, sh)
         Assert.True(read.Enabled())
         Assert.Equal(conn.Type, read.Connection.Type)
-        If source <> "FixedText" Then Assert.Equal("a > 1", read.Connection.CustomFilter)
+        If source <> "FixedText" Then Assert.Equal("a > 1" & vbCrLf & "or a < 0", read.Connection.CustomFilter)
         Select Case source
             Case "FixedText"
                 Assert.Equal("Fixed", read.ToTicker())
@@ -146,14 +147,14 @@ Public Class LibraryTests
                 Assert.Equal(columns, read.ConnectionObject.RSS.Columns)
             Case Else
                 Assert.Equal(CInt(conn.Database.Type), CInt(read.ConnectionObject.Database.Type))
-                Assert.Equal({"news", "True", "30"}, {read.ConnectionObject.Database.SQL, CStr(read.ConnectionObject.Database.TableDirect), CStr(read.ConnectionObject.Database.RefreshRate)})
+                Assert.Equal({"SELECT *" & vbCrLf & "FROM news", "True", "30"}, {read.ConnectionObject.Database.SQL, CStr(read.ConnectionObject.Database.TableDirect), CStr(read.ConnectionObject.Database.RefreshRate)})
                 Assert.Equal(columns, read.ConnectionObject.Database.Columns)
                 Dim expected As String = ""
                 Select Case source
                     Case "Access" : expected = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=/data/news.accdb;Jet OLEDB:System Database=/data/system.mdw;User ID=Admin;Password="
                     Case "SQLServer" : expected = "Data Source=db1;Initial Catalog=news;Integrated Security=True"
                     Case "OLEDB" : expected = "Provider=Any;Data Source=x"
-                    Case "ODBC" : expected = "DSN=NewsDSN;UID=u;PWD=p"
+                    Case "ODBC" : expected = "DSN=NewsDSN;UID=u;PWD=secret-pw"
                 End Select
                 Assert.Equal(expected, read.ConnectionObject.Database.ConnectionString)
         End Select

@@ -38,7 +38,7 @@ Public Class SlideShowTests
         Assert.Equal("", sh.TextFrame.TextRange.Text)
         Dim sp As SerializedProperties
         Using s As New IO.FileStream(settingsFile, IO.FileMode.Open)
-            sp = CType(New BinaryFormatter().Deserialize(s), SerializedProperties)
+            sp = CType(New BinaryFormatter With {.Binder = New SerializedPropertiesBinder}.Deserialize(s), SerializedProperties)
         End Using
         Assert.Equal(200.0F, sp.Left)
         Assert.Equal(1520.0F, sp.Width)
@@ -82,7 +82,7 @@ Public Class SlideShowTests
         ' What TickerPointTicker's Application_Startup does with the file, below the window.
         Dim sp As SerializedProperties
         Using s As New IO.FileStream(settingsFile, IO.FileMode.Open)
-            sp = CType(New BinaryFormatter().Deserialize(s), SerializedProperties)
+            sp = CType(New BinaryFormatter With {.Binder = New SerializedPropertiesBinder}.Deserialize(s), SerializedProperties)
         End Using
         Dim props As New TP30.TPProperties With {.ArticleSeparator = sp.ArticleSeparator, .PrefixText = sp.PrefixText}
         props.Connection.Type = sp.Connection.Type

@@ -110,4 +110,20 @@ Namespace Global.ValneRio.TickerPoint.Library
         End Class
     End Class
 
+    ''' <summary>
+    ''' Lets a settings file hold only the types SerializedProperties is made of: those of this
+    ''' namespace, a DataTable and lists of strings. Any other type stops the read.
+    ''' </summary>
+    Public Class SerializedPropertiesBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+
+        Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
+            Dim t As Type = Nothing
+            If typeName.StartsWith(GetType(SerializedProperties).Namespace & ".") Then t = GetType(SerializedProperties).Assembly.GetType(typeName)
+            If t Is Nothing Then t = {GetType(DataTable), GetType(SerializationFormat), GetType(Version), GetType(List(Of String))}.FirstOrDefault(Function(a) a.FullName = typeName)
+            If t Is Nothing Then Throw New System.Runtime.Serialization.SerializationException("Not a settings type: " & typeName)
+            Return t
+        End Function
+    End Class
+
 End Namespace

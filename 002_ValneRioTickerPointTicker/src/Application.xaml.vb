@@ -69,11 +69,14 @@ Class Application
                     pplib.Logging.LogMessageToFile("KXD 3")
 
                     Dim s As New System.IO.FileStream(configurationfile, System.IO.FileMode.Open)
-                    Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                    Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter With {.Binder = New TickerPoint.Library.SerializedPropertiesBinder}
 
-                    Dim sp As TickerPoint.Library.SerializedProperties = bf.Deserialize(s)
-
-                    s.Close()
+                    Dim sp As TickerPoint.Library.SerializedProperties
+                    Try
+                        sp = bf.Deserialize(s)
+                    Finally
+                        s.Close()
+                    End Try
 
                     Dim w As New MainWindow
 
@@ -240,7 +243,7 @@ Class Application
                                 .Database.Columns = sp.ConnectionObject.Database.Columns
                                 .Database.RefreshRate = sp.ConnectionObject.Database.RefreshRate
                                 Try
-                                    pplib.Logging.LogMessageToFile("ConnectionString " & .Database.ConnectionString.ToString)
+                                    pplib.Logging.LogMessageToFile("ConnectionString " & Text.RegularExpressions.Regex.Replace(.Database.ConnectionString.ToString, "(?i)(pwd|password)\s*=\s*(""[^""]*""|'[^']*'|[^;]*)", "$1=***"))
                                     pplib.Logging.LogMessageToFile("TableDirect " & .Database.TableDirect.ToString)
                                     pplib.Logging.LogMessageToFile("SQL " & .Database.SQL.ToString)
                                     pplib.Logging.LogMessageToFile("RefreshRate " & .Database.RefreshRate.ToString)

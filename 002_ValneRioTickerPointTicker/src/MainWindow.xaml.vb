@@ -119,6 +119,7 @@ Partial Public Class MainWindow
                 pplib.Logging.LogMessageToFile("StartTicker initiated")
             End With
         Catch ex As Exception
+            pplib.Logging.LogMessageToFile("StartTicker failed: " & ex.Message)
         End Try
     End Sub
 

@@ -17,6 +17,9 @@ Public Class TPProperties
     'Tags mit Tickerkonfiguration
     Friend Const ccTagPrefix As String = "VALNERIO TICKERPOINT "
     Friend Const ccSeparator As String = vbLf
+    ' A line feed inside a text (fixed text, filter, SQL) is stored as this, so it does not split
+    ' the tag.
+    Friend Const ccLineFeed As String = "##LF##"
     Friend Const ccProductName As String = "VALNERIO TICKERPOINT PRODUCTNAME"
     Friend Const ccVersion As String = "VALNERIO TICKERPOINT VERSION"
     Friend Const ccType As String = "VALNERIO TICKERPOINT TYPE"
@@ -70,7 +73,7 @@ Public Class TPProperties
                     _conn.Type = pparts(0)
                     Select Case _conn.Type
                         Case TickerPoint.Library.TPConnection.enumConnectionTypes.FixedText
-                            _conn.FixedText = pparts(1)
+                            _conn.FixedText = Replace(pparts(1), ccLineFeed, vbLf)
                         Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                             _conn.Database.Type = CInt(pparts(1))
                             Select Case _conn.Database.Type
@@ -78,33 +81,33 @@ Public Class TPProperties
                                     _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
                                     _conn.Database.Access.File = pparts(2)
                                     _conn.Database.Access.Username = pparts(3)
-                                    _conn.Database.Access.Password = pparts(4)
+                                    _conn.Database.Access.Password = Unprotect(pparts(4))
                                     _conn.Database.Access.WorkgroupFile = pparts(5)
-                                    _conn.CustomFilter = pparts(6)
+                                    _conn.CustomFilter = Replace(pparts(6), ccLineFeed, vbLf)
                                 Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                                     _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                                     _conn.Database.SQLServer.Server = pparts(2)
                                     _conn.Database.SQLServer.UseNTSecurity = pparts(3)
                                     _conn.Database.SQLServer.UseUsernameAndPassword = pparts(4)
                                     _conn.Database.SQLServer.Username = pparts(5)
-                                    _conn.Database.SQLServer.Password = pparts(6)
+                                    _conn.Database.SQLServer.Password = Unprotect(pparts(6))
                                     _conn.Database.SQLServer.Database = pparts(7)
-                                    _conn.CustomFilter = pparts(8)
+                                    _conn.CustomFilter = Replace(pparts(8), ccLineFeed, vbLf)
                                 Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                                     _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                                     _conn.Database.OLEDB.Provider = pparts(2)
-                                    _conn.CustomFilter = pparts(3)
+                                    _conn.CustomFilter = Replace(pparts(3), ccLineFeed, vbLf)
                                 Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                                     _conn.Database.Type = TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                                     _conn.Database.ODBC.Server = pparts(2)
                                     _conn.Database.ODBC.Username = pparts(3)
-                                    _conn.Database.ODBC.Password = pparts(4)
-                                    _conn.CustomFilter = pparts(5)
+                                    _conn.Database.ODBC.Password = Unprotect(pparts(4))
+                                    _conn.CustomFilter = Replace(pparts(5), ccLineFeed, vbLf)
                             End Select
                         Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                             Dim conn2 As TickerPoint.Library.TPConnection.ExcelConnection = _conn.NewExcelConnection
                             conn2.Filename = pparts(1)
-                            _conn.CustomFilter = pparts(2)
+                            _conn.CustomFilter = Replace(pparts(2), ccLineFeed, vbLf)
                             _conn.Excel = conn2
                         Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                             Dim conn2 As TickerPoint.Library.TPConnection.TextFileConnection = _conn.NewTextFileConnection
@@ -119,17 +122,17 @@ Public Class TPProperties
                             conn2.RefreshRate = CDbl(pparts(5))
                             Dim columnparts() As String = Split(pparts(6), "|")
                             conn2.Columns = columnparts.ToList
-                            _conn.CustomFilter = pparts(7)
+                            _conn.CustomFilter = Replace(pparts(7), ccLineFeed, vbLf)
                             _conn.Textfile = conn2
                         Case TickerPoint.Library.TPConnection.enumConnectionTypes.XML
                             Dim conn2 As TickerPoint.Library.TPConnection.XMLConnection = _conn.NewXMLConnection
                             conn2.Filename = pparts(1)
-                            _conn.CustomFilter = pparts(2)
+                            _conn.CustomFilter = Replace(pparts(2), ccLineFeed, vbLf)
                             _conn.XML = conn2
                         Case TickerPoint.Library.TPConnection.enumConnectionTypes.RSSFeed
                             Dim conn2 As TickerPoint.Library.TPConnection.RSSConnection = _conn.NewRSSConnection
                             conn2.Filename = pparts(1)
-                            _conn.CustomFilter = pparts(2)
+                            _conn.CustomFilter = Replace(pparts(2), ccLineFeed, vbLf)
                             _conn.RSS = conn2
                     End Select
                 Case ccConnectionObjectPrefix
@@ -151,7 +154,7 @@ Public Class TPProperties
                                 Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                                     _connobj.Database.ConnectionString = _conn.Database.ODBC.ConnectionString
                             End Select
-                            _connobj.Database.SQL = pparts(3)
+                            _connobj.Database.SQL = Replace(pparts(3), ccLineFeed, vbLf)
                             _connobj.Database.TableDirect = CBool(pparts(4))
                             _connobj.Database.RefreshRate = CDbl(pparts(5))
                             Dim columnparts() As String = Split(pparts(6), "|")
@@ -423,36 +426,36 @@ Public Class TPProperties
         connstring = CInt(conn.Type)
         Select Case conn.Type
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.FixedText
-                connstring += ccSeparator + conn.FixedText
+                connstring += ccSeparator + Replace(conn.FixedText, vbLf, ccLineFeed)
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
                 connstring += ccSeparator & CInt(conn.Database.Type)
                 Select Case conn.Database.Type
                     Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftAccess
                         connstring += ccSeparator + conn.Database.Access.File
                         connstring += ccSeparator + conn.Database.Access.Username
-                        connstring += ccSeparator + conn.Database.Access.Password
+                        connstring += ccSeparator + Protect(conn.Database.Access.Password)
                         connstring += ccSeparator + conn.Database.Access.WorkgroupFile
-                        connstring += ccSeparator + conn.CustomFilter
+                        connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
                     Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftSQLServer
                         connstring += ccSeparator + conn.Database.SQLServer.Server
                         connstring += ccSeparator & CInt(conn.Database.SQLServer.UseNTSecurity)
                         connstring += ccSeparator & CInt(conn.Database.SQLServer.UseUsernameAndPassword)
                         connstring += ccSeparator + conn.Database.SQLServer.Username
-                        connstring += ccSeparator + conn.Database.SQLServer.Password
+                        connstring += ccSeparator + Protect(conn.Database.SQLServer.Password)
                         connstring += ccSeparator + conn.Database.SQLServer.Database
-                        connstring += ccSeparator + conn.CustomFilter
+                        connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
                     Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.MicrosoftOLEDB
                         connstring += ccSeparator + conn.Database.OLEDB.Provider
-                        connstring += ccSeparator + conn.CustomFilter
+                        connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
                     Case TickerPoint.Library.TPConnection.DatabaseConnection.enumDatabaseTypes.ODBC
                         connstring += ccSeparator + conn.Database.ODBC.Server
                         connstring += ccSeparator + conn.Database.ODBC.Username
-                        connstring += ccSeparator + conn.Database.ODBC.Password
-                        connstring += ccSeparator + conn.CustomFilter
+                        connstring += ccSeparator + Protect(conn.Database.ODBC.Password)
+                        connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
                 End Select
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                 connstring += ccSeparator + conn.Excel.Filename
-                connstring += ccSeparator + conn.CustomFilter
+                connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.TextFile
                 connstring += ccSeparator + conn.Textfile.Description
                 connstring += ccSeparator + conn.Textfile.FileName
@@ -473,13 +476,13 @@ Public Class TPProperties
                     End If
                 Next
                 connstring += ccSeparator + columnstring
-                connstring += ccSeparator + conn.CustomFilter
+                connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.XML
                 connstring += ccSeparator + conn.XML.Filename
-                connstring += ccSeparator + conn.CustomFilter
+                connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.RSSFeed
                 connstring += ccSeparator + conn.RSS.Filename
-                connstring += ccSeparator + conn.CustomFilter
+                connstring += ccSeparator + Replace(conn.CustomFilter, vbLf, ccLineFeed)
         End Select
         tags.Add(ccConnectionPrefix, connstring)
         tags = Nothing
@@ -495,7 +498,7 @@ Public Class TPProperties
         connstring += ccSeparator & CInt(connobj.Type)
         Select Case conn.Type
             Case TickerPoint.Library.TPConnection.enumConnectionTypes.DatabaseTable
-                connstring += ccSeparator + connobj.Database.SQL
+                connstring += ccSeparator + Replace(connobj.Database.SQL, vbLf, ccLineFeed)
                 connstring += ccSeparator & CInt(connobj.Database.TableDirect)
                 connstring += ccSeparator & connobj.Database.RefreshRate
                 For Each col As String In connobj.Database.Columns
@@ -551,6 +554,27 @@ Public Class TPProperties
 #End Region
 
 #Region "Tagmanagement"
+    ''' <summary>
+    ''' Passwords are stored in the tags encrypted for the current Windows user, so others who
+    ''' get the presentation cannot read them. An empty password stays empty.
+    ''' </summary>
+    Private Shared Function Protect(password As String) As String
+        If String.IsNullOrEmpty(password) Then Return ""
+        Return Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(password), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+    End Function
+
+    ''' <summary>
+    ''' A password that cannot be decrypted, such as one stored in plain text, is taken as it
+    ''' stands.
+    ''' </summary>
+    Private Shared Function Unprotect(stored As String) As String
+        Try
+            Return System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(stored), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch
+            Return stored
+        End Try
+    End Function
+
     Private Sub WriteTag(name As String, value As String)
         If _RunTimeMode = False Then
             Dim found As Boolean = False
