@@ -10,7 +10,7 @@ Public Class SourceTests
     Public Sub TextFile_DialogRules_AndTheTickerFollowsTheChosenColumnOrder()
         OpenPresentation()
         Dim file As String = TempFile("weather.csv", "City,Sky,Degrees" & vbCrLf & "Rome,Sun,24" & vbCrLf & "Oslo,Rain,9")
-        Dim nextWhenMissing As Boolean, nextWhenFound As Boolean, columns As String() = Nothing
+        Dim nextWhenMissing As Boolean, nextWhenFound As Boolean, nextWithOneColumn As Boolean, columns As String() = Nothing
         Dim filterMessage As Integer
         SelectShape("TextBox 3")
         Click("ToggleButtonTextFiles", Sub() Answer(Of TP30.TextFile)(
@@ -27,6 +27,8 @@ Public Class SourceTests
                 Dim list As CheckedListBox = Find(Of CheckedListBox)(f, "ListBoxDataColumns")
                 columns = list.Items.Cast(Of String).ToArray()
                 list.SetItemChecked(list.Items.IndexOf("City"), True)
+                Application.DoEvents()
+                nextWithOneColumn = Find(Of Button)(f, "ButtonNext").Enabled
                 list.SetItemChecked(list.Items.IndexOf("Sky"), True)
                 Press(f, "ButtonNext")
                 Find(Of CheckBox)(f, "CheckBoxCustomFilter").Checked = True
@@ -45,6 +47,7 @@ Public Class SourceTests
             End Sub))
         Assert.False(nextWhenMissing)
         Assert.True(nextWhenFound)
+        Assert.True(nextWithOneColumn)
         Assert.Equal({"City", "Degrees", "Sky"}, columns)
         Assert.Equal("Successfully tested.", Messages(filterMessage))
         Assert.Equal("Sun - Rome", Shape("TextBox 3").TextFrame.TextRange.Text)
@@ -158,7 +161,8 @@ Public Class SourceTests
             End Sub)))
         Assert.NotNull(bindFailure)
         Dim sh As PowerPoint.Shape = Shape("TextBox 3")
-        Assert.Equal("2" & vbLf & "1" & vbLf & db & vbLf & vbLf & "pw" & vbLf & vbLf, Tag(sh, "VALNERIO TICKERPOINT CONNECTION"))
+        Assert.StartsWith("2" & vbLf & "1" & vbLf & db & vbLf & vbLf, Tag(sh, "VALNERIO TICKERPOINT CONNECTION"))
+        Assert.DoesNotContain(vbLf & "pw" & vbLf, Tag(sh, "VALNERIO TICKERPOINT CONNECTION"))
         Dim props As New TP30.TPProperties(App.ActivePresentation, sh)
         Assert.Equal("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & db & ";Jet OLEDB:Database Password=pw", props.ConnectionObject.Database.ConnectionString)
         Assert.True(Control(Of RibbonToggleButton)("ToggleButtonMicrosoftAccess").Checked)
