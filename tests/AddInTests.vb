@@ -157,6 +157,7 @@ Public Class AddInTests
                                                                          f.RefreshRate = 1
                                                                          f.PopulateDataColumns()
                                                                          f.DataColumns = columns.ToList()
+                                                                         f.Bind()
                                                                          Press(f, "ButtonClose")
                                                                      End Sub))
     End Sub

@@ -28,6 +28,8 @@ Public Class SlideShowTests
         AddInTests.TextFileTicker("TextBox 3", file, {"Headline"})
         Dim sh As PowerPoint.Shape = Shape("TextBox 3")
         sh.TextFrame.TextRange.Font.Color.RGB = &HFF
+        ' A 4:3 slide on the 16:9 screen: the show scales both axes by 2 and centres the slide.
+        pres.PageSetup.SlideWidth = 720
         pres.Saved = Microsoft.Office.Core.MsoTriState.msoTrue
         Dim runtime As New TP30.TPRuntime(New PowerPoint.SlideShowWindow(pres))
         Dim processes As List(Of Process) = runtime.Start()
@@ -40,7 +42,7 @@ Public Class SlideShowTests
         Using s As New IO.FileStream(settingsFile, IO.FileMode.Open)
             sp = CType(New BinaryFormatter With {.Binder = New SerializedPropertiesBinder}.Deserialize(s), SerializedProperties)
         End Using
-        Assert.Equal(200.0F, sp.Left)
+        Assert.Equal(440.0F, sp.Left)
         Assert.Equal(1520.0F, sp.Width)
         Assert.Equal(960.0F, sp.Top)
         Assert.Equal(&HFF, sp.TickerForeColor)

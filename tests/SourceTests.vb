@@ -52,23 +52,39 @@ Public Class SourceTests
         Assert.Equal("Successfully tested.", Messages(filterMessage))
         Assert.Equal("Sun - Rome", Shape("TextBox 3").TextFrame.TextRange.Text)
         Assert.True(Control(Of RibbonToggleButton)("ToggleButtonTextFiles").Checked)
+        ' Reopened, a third column is checked and the dialog closed without the order page.
+        Click("ToggleButtonTextFiles", Sub() Answer(Of TP30.TextFile)(
+            Sub(f)
+                Dim list As CheckedListBox = Find(Of CheckedListBox)(f, "ListBoxDataColumns")
+                list.SetItemChecked(list.Items.IndexOf("Degrees"), True)
+                Press(f, "ButtonClose")
+            End Sub))
+        Assert.Equal("Rome - 24 - Sun", Shape("TextBox 3").TextFrame.TextRange.Text)
     End Sub
 
     <Fact>
     Public Sub XMLFile_TableAndColumnsBecomeTheTicker()
         OpenPresentation()
         Dim file As String = TempFile("news.xml", "<news><item><title>Alpha</title><source>A</source></item><item><title>Beta</title><source>B</source></item><meta><owner>x</owner></meta></news>")
+        Dim tables As String() = Nothing, incomplete As Integer
         SelectShape("TextBox 4")
         Click("ToggleButtonXML", Sub() Answer(Of TP30.XMLFile)(
             Sub(f)
+                f.File = TempFile("other.xml", "<r><row><a>1</a></row><row><a>2</a></row></r>")
                 f.File = file
+                tables = Find(Of ListBox)(f, "ListBoxTables").Items.Cast(Of String).ToArray()
                 f.DataTable = "item"
                 f.PopulateDataColumns()
+                AnswerMessage()
+                incomplete = Messages.Count
+                Press(f, "ButtonClose")
                 f.DataColumns = New List(Of String) From {"title"}
                 f.CustomFilter = "source = 'B'"
                 Press(f, "ButtonClose")
             End Sub))
         Dim sh As PowerPoint.Shape = Shape("TextBox 4")
+        Assert.DoesNotContain("row", tables)
+        Assert.Equal("The information is not complete. Please verify and correct.", Messages(incomplete))
         Assert.Equal("Beta", sh.TextFrame.TextRange.Text)
         Assert.Equal("5" & vbLf & file & vbLf & "source = 'B'", Tag(sh, "VALNERIO TICKERPOINT CONNECTION"))
         ' Changed into a fixed-text ticker, the shape keeps no XML part.
@@ -99,18 +115,30 @@ Public Class SourceTests
                     End Try
                 End While
             End Sub)
+        Dim culture As String = Nothing, original As Globalization.CultureInfo = Nothing, incomplete As Integer
         Try
             OpenPresentation()
             SelectShape("Title 1")
+            Ui(Sub()
+                   original = Threading.Thread.CurrentThread.CurrentCulture
+                   Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+               End Sub)
             Click("ToggleButtonRSS", Sub() Answer(Of TP30.RSSFile)(
                 Sub(f)
                     f.File = "http://127.0.0.1:" & port & "/feed"
                     f.PopulateDataColumns()
+                    AnswerMessage()
+                    incomplete = Messages.Count
+                    Press(f, "ButtonClose")
                     f.DataColumns = New List(Of String) From {"Category", "Title"}
                     Press(f, "ButtonClose")
                 End Sub))
+            Ui(Sub() culture = Threading.Thread.CurrentThread.CurrentCulture.Name)
             Assert.Equal("World - First  foremost * Local - Second", Shape("Title 1").TextFrame.TextRange.Text)
+            Assert.Equal("en-GB", culture)
+            Assert.Equal("The information is not complete. Please verify and correct.", Messages(incomplete))
         Finally
+            If original IsNot Nothing Then Ui(Sub() Threading.Thread.CurrentThread.CurrentCulture = original)
             listener.Stop()
         End Try
     End Sub
@@ -118,23 +146,26 @@ Public Class SourceTests
     <Fact>
     Public Sub SQLServer_SettingsBecomeTags_AndTheDialogReportsTheFailure()
         OpenPresentation()
-        Dim first As Integer = Messages.Count
+        Dim first As Integer = Messages.Count, integratedValid As Boolean
         SelectShape("TextBox 3")
         ' The ribbon then binds the new ticker's database, which cannot be reached here.
         Dim bindFailure As Exception = Record.Exception(Sub() Click("ToggleButtonMicrosoftSQLServer", Sub() Answer(Of TP30.DatabaseSQLServer)(
             Sub(f)
                 f.Server = "127.0.0.1,1"
+                f.TableDirect = False
+                f.CustomSQL = "SELECT headline FROM news"
+                f.UseNTSecurity = True
+                integratedValid = f.AllValid()
                 f.UseUsernameAndPassword = True
                 f.Username = "reader"
                 f.Password = "secret"
-                f.TableDirect = False
-                f.CustomSQL = "SELECT headline FROM news"
                 ' The user opens the database list, which asks the server.
                 AnswerMessage()
                 GetType(ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Find(Of ComboBox)(f, "ComboBoxDatabase"), {EventArgs.Empty})
                 Press(f, "ButtonClose")
             End Sub)))
         Assert.NotNull(bindFailure)
+        Assert.True(integratedValid)
         Assert.StartsWith("Failed to retrieve list of databases. ", Messages(first))
         Dim props As New TP30.TPProperties(App.ActivePresentation, Shape("TextBox 3"))
         Assert.Equal("127.0.0.1,1", props.Connection.Database.SQLServer.Server)
@@ -190,18 +221,21 @@ Public Class SourceTests
     <Fact>
     Public Sub Excel_DialogOpens_AndWithoutASheetNothingIsStored()
         OpenPresentation()
-        Dim opened As Boolean
+        Dim opened As Boolean, first As Integer = Messages.Count
         SelectShape("TextBox 3")
         Click("ToggleButtonExcelFiles", Sub() Answer(Of TP30.Excel)(
             Sub(f)
                 opened = True
                 f.File = TempFile("book.xlsx", "")
+                AnswerMessage()
+                f.ValidateChildren()
                 f.Range = "A1:B4"
                 AnswerMessage()
                 Press(f, "ButtonClose")
                 Press(f, "ButtonCancel")
             End Sub))
         Assert.True(opened)
+        Assert.StartsWith("Error reading datasheets from file ", Messages(first))
         Assert.Equal("The information is not complete. Please verify and correct.", Messages.Last())
         Assert.Equal(0, Shape("TextBox 3").Tags.Count)
     End Sub

@@ -200,9 +200,9 @@ Module Database
 
    'Open Excel file as data
    Public Function OpenExcelFileWork(ByVal file As String, ByVal Sheet As String, ByVal Range As String, ByVal firstrowfieldnames As Boolean) As DataTable
+      Dim excelConnection As OleDbConnection = Nothing
       Try
 
-         Dim excelConnection As OleDbConnection = Nothing
          Dim excelConnectionstring As String
          Dim excelCommand As OleDbCommand
          Dim excelAdapter As OleDbDataAdapter
@@ -274,16 +274,17 @@ Module Database
          Return excelDataset.Tables(0)
 
       Catch ex As Exception
+         If excelConnection IsNot Nothing Then excelConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
 
    'Open Database as data
    Private Function OpenDatabaseOLEDBWork(ByVal connectionstring As String, ByVal sql As String, ByVal TableDirect As Boolean) As DataTable
+      Dim oledbConnection As OleDbConnection = Nothing
       Try
 
          Dim dataset As DataSet = New DataSet
-         Dim oledbConnection As OleDbConnection = Nothing
          Dim command As OleDbCommand
          Dim adapter As OleDbDataAdapter
 
@@ -314,15 +315,16 @@ Module Database
          End If
 
       Catch ex As Exception
+         If oledbConnection IsNot Nothing Then oledbConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
 
    Private Function OpenDatabaseSQLServerWork(ByVal connectionstring As String, ByVal sql As String, ByVal TableDirect As Boolean) As DataTable
+      Dim SQLConnection As SqlConnection = Nothing
       Try
 
          Dim dataset As DataSet = New DataSet
-         Dim SQLConnection As SqlConnection = Nothing
          Dim command As SqlCommand
          Dim adapter As SqlDataAdapter
 
@@ -352,15 +354,16 @@ Module Database
          End If
 
       Catch ex As Exception
+         If SQLConnection IsNot Nothing Then SQLConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
 
    Private Function OpenDatabaseODBCWork(ByVal connectionstring As String, ByVal sql As String, ByVal TableDirect As Boolean) As DataTable
+      Dim ODBCConnection As OdbcConnection = Nothing
       Try
 
          Dim dataset As DataSet = New DataSet
-         Dim ODBCConnection As OdbcConnection = Nothing
          Dim command As OdbcCommand
          Dim adapter As OdbcDataAdapter
 
@@ -389,15 +392,16 @@ Module Database
          End If
 
       Catch ex As Exception
+         If ODBCConnection IsNot Nothing Then ODBCConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
 
    Private Function DatabaseSchemaOLEDBWork(ByVal connectionstring As String) As List(Of String)
+      Dim oledbConnection As OleDbConnection = Nothing
       Try
          Dim list As New List(Of String)
          Dim datatable As New DataTable
-         Dim oledbConnection As OleDbConnection = Nothing
 
          oledbConnection = New OleDbConnection(connectionstring)
          oledbConnection.Open()
@@ -433,15 +437,16 @@ Module Database
          Return list
 
       Catch ex As Exception
+         If oledbConnection IsNot Nothing Then oledbConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
 
    Private Function DatabaseSchemaSQLServerWork(ByVal connectionstring As String) As List(Of String)
+      Dim SQLConnection As SqlConnection = Nothing
       Try
          Dim list As New List(Of String)
          Dim dataset As New DataSet
-         Dim SQLConnection As SqlConnection = Nothing
          Dim command As SqlCommand
          Dim adapter As SqlDataAdapter
 
@@ -472,15 +477,16 @@ Module Database
          Return list
 
       Catch ex As Exception
+         If SQLConnection IsNot Nothing Then SQLConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
 
    Private Function DatabaseSchemaODBCWork(ByVal connectionstring As String) As List(Of String)
+      Dim ODBCConnection As OdbcConnection = Nothing
       Try
          Dim list As New List(Of String)
          Dim datatable As New DataTable
-         Dim ODBCConnection As OdbcConnection = Nothing
 
          ODBCConnection = New OdbcConnection(connectionstring)
          ODBCConnection.Open()
@@ -494,6 +500,7 @@ Module Database
          Return list
 
       Catch ex As Exception
+         If ODBCConnection IsNot Nothing Then ODBCConnection.Close()
          Throw New Exception(ex.Message)
       End Try
    End Function
@@ -605,8 +612,8 @@ Module Database
             row("Description") = irss.Items(i).Description
             row("Link") = TrimLength(CStr(irss.Items(i).Link), table.Columns("Link").MaxLength)
 
-            ' The first IsDate test runs under the thread's current culture, but the value is
-            ' parsed as en-US. The thread keeps en-US from then on, so later tests also use en-US.
+            ' The IsDate test runs under the thread's current culture, but the value is parsed as
+            ' en-US.
             If IsDate(irss.Items(i).PubDate) Then
                row("PubDate") = ConvertDateToLocalCulture(CStr(irss.Items(i).PubDate))
             Else
@@ -675,10 +682,9 @@ Module Database
 
    Private Function ConvertDoubleToLocalCulture(ByVal d As String) As Double
       If d <> "" Then
-         ' Sets the calling thread's culture to en-US and leaves it so after return. An empty
-         ' string gives 0 without parsing.
-         Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-         Return Convert.ToDouble(d)
+         ' Parsed as en-US; the calling thread's culture is left as it is. An empty string gives 0
+         ' without parsing.
+         Return Convert.ToDouble(d, New System.Globalization.CultureInfo("en-US"))
       Else
          Return 0
       End If
@@ -686,17 +692,15 @@ Module Database
 
 
    Private Function ConvertDateToLocalCulture(ByVal d As String) As DateTime
-      ' Leaves the calling thread's culture as en-US after return.
-      Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-      Return Convert.ToDateTime(d)
+      ' Parsed as en-US; the calling thread's culture is left as it is.
+      Return Convert.ToDateTime(d, New System.Globalization.CultureInfo("en-US"))
    End Function
 
    ''' <summary>
    ''' Date and time are joined with a space and parsed together under en-US.
    ''' </summary>
    Private Function ConvertDateToLocalCulture(ByVal d As String, ByVal t As String) As DateTime
-      Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
-      Return Convert.ToDateTime(d + " " + t)
+      Return Convert.ToDateTime(d + " " + t, New System.Globalization.CultureInfo("en-US"))
    End Function
 
    ''' <summary>

@@ -176,6 +176,7 @@ Public Class DatabaseAccess
           ButtonNext.Enabled = Value
           ButtonTest.Enabled = Value
         Case 2
+          ButtonNext.Enabled = Value
           ButtonTest2.Enabled = Value
       End Select
 
@@ -360,6 +361,8 @@ Public Class DatabaseAccess
           Next
         End With
       Else
+        ' An order page never visited is built from the checks first.
+        PopulateSortedDataColumns()
         With ListBoxSortedDataColumns
           For i As Integer = 0 To .Items.Count - 1
             lst.Add(.Items(i).ToString)
@@ -551,9 +554,9 @@ Public Class DatabaseAccess
       strSQL = TextBoxCustomSQL.Text
     End If
 
-    ' Tag holds the table name or SQL last queried. A new query clears the list and with it all
-    ' checks.
-    If ListBoxDataColumns.Tag <> strSQL Then
+    ' Tag holds the file and the table name or SQL last queried. A new query clears the list and
+    ' with it all checks.
+    If ListBoxDataColumns.Tag <> Me.Database & " " & strSQL Then
 
       'Set the mouse pointer to "hour glass"
       Me.Cursor = Cursors.WaitCursor
@@ -608,7 +611,7 @@ Public Class DatabaseAccess
 
       ' Set even when the query failed and the list is empty, so the same SQL is not queried again
       ' until it changes.
-      ListBoxDataColumns.Tag = strSQL
+      ListBoxDataColumns.Tag = Me.Database & " " & strSQL
 
     End If
 
@@ -634,8 +637,10 @@ Public Class DatabaseAccess
   End Sub
 
   Private Sub ListBoxDataColumns_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
-    ' Clearing the Tag marks the order list for a rebuild on the next visit to page 5.
+    ' Clearing the Tag marks the order list for a rebuild on the next visit to page 5. Next
+    ' follows the check once it is made.
     ListBoxSortedDataColumns.Tag = ""
+    If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
   End Sub
 
   Private Sub ListBoxDataColumns_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged

@@ -304,6 +304,8 @@ Public Class DatabaseODBC
                     Next
                 End With
             Else 'Get the data columns from the sorted columns listbox
+                ' An order page never visited is built from the checks first.
+                PopulateSortedDataColumns()
                 With ListBoxSortedDataColumns
                     For i As Integer = 0 To .Items.Count - 1
                         ColumnNames.Add(.Items.Item(i).ToString)
@@ -565,9 +567,9 @@ Public Class DatabaseODBC
         ElseIf RadioButtonCustomSQL.Checked Then
             DataObjectName = TextBoxCustomSQL.Text
         End If
-        ' The Tag holds the table name or SQL text the columns came from. Editing the SQL or
-        ' picking another object forces a reload, but changing only the DSN does not.
-        If ListBoxDataColumns.Tag <> DataObjectName Then
+        ' The Tag holds the DSN and the table name or SQL text the columns came from. Changing
+        ' either forces a reload.
+        If ListBoxDataColumns.Tag <> Me.Server & " " & DataObjectName Then
             Cursor = Cursors.WaitCursor
             ListBoxDataColumns.Items.Clear()
             ListBoxDataColumns.Sorted = True
@@ -603,7 +605,7 @@ Public Class DatabaseODBC
                 If ListBoxDataColumns.Items.Count > 0 Then ListBoxDataColumns.SelectedIndex = 0
             End With
             Cursor = Cursors.Default
-            ListBoxDataColumns.Tag = DataObjectName
+            ListBoxDataColumns.Tag = Me.Server & " " & DataObjectName
         End If
     End Sub
     Private Sub PopulateSortedDataColumns()
@@ -629,8 +631,9 @@ Public Class DatabaseODBC
     'When an item is checked or unchecked, clear the tag so that it gets re-generated.
     Private Sub ListBoxDataColumns_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
         ' "" differs from any non-empty object name or SQL text, so PopulateSortedDataColumns
-        ' rebuilds the list on the next visit to page 5.
+        ' rebuilds the list on the next visit to page 5. Next follows the check once it is made.
         ListBoxSortedDataColumns.Tag = ""
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
     End Sub
 
     Private Sub ListBoxDataColumns_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged

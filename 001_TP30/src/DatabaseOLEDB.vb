@@ -317,6 +317,8 @@ Public Class DatabaseOLEDB
                     Next
                 End With
             Else
+                ' An order page never visited is built from the checks first.
+                Me.PopulateSortedDataColumns()
                 ' Multiple columns selected
                 With Me.ListBoxSortedDataColumns
                     For i As Integer = 0 To .Items.Count - 1 Step 1
@@ -480,9 +482,9 @@ Public Class DatabaseOLEDB
             SQL = TextBoxCustomSQL.Text
         End If
 
-        ' Check if the tag of the listbox equals the connectionstring.
-        ' If so, the list has not yet been updated
-        If Me.ListBoxDataColumns.Tag <> SQL Then
+        ' Check if the tag of the listbox equals the connectionstring and SQL.
+        ' If not, the list has not yet been updated
+        If Me.ListBoxDataColumns.Tag <> Me.Provider & " " & SQL Then
             ' Columns are listed alphabetically because Sorted is set, not in source order, so the
             ' order on page 5 starts from that.
             Me.Cursor = Cursors.WaitCursor
@@ -531,7 +533,7 @@ Public Class DatabaseOLEDB
             End With
             Me.Cursor = Cursors.Default
             ' Update the tag of the listbox to match the current connectionstring
-            ListBoxDataColumns.Tag = SQL
+            ListBoxDataColumns.Tag = Me.Provider & " " & SQL
         End If
     End Sub
 
@@ -568,8 +570,9 @@ Public Class DatabaseOLEDB
     Private Sub ListBoxDataColumns_ItemCheck(ByVal sender As Object, e As ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
         ' It's the user who changes the items of the ListBoxDataColumns.
         ' So set the tag of the SortedListBox to nothing and this will
-        ' Update the SortedListbox and adjust the tag.
+        ' Update the SortedListbox and adjust the tag. Next follows the check once it is made.
         ListBoxSortedDataColumns.Tag = ""
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
     End Sub
     Private Sub ListBoxDataColumns_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged
         ' On page 3 IsValid changes no buttons; SetControls does the work there.

@@ -251,10 +251,9 @@ Public Class DatabaseSQLServer
 
         ' Check if we have a server
         If Me.TextBoxServer.Text.Length > 0 Then
-            ' With integrated security chosen this always reports the information as incomplete.
-            ' Only the username and password branch can return True.
+            ' With integrated security only a table or query must be chosen.
             If Me.RadioButtonNTIngetratedSecurity.Checked Then
-                valid = False
+                valid = Not ((Me.RadioButtonDataObjects.Checked And ListBoxDataObjects.SelectedIndex = -1) Or (Me.RadioButtonCustomSQL.Checked And TextBoxCustomSQL.Text.Length = 0))
 
             ElseIf Me.RadioButtonUsernameAndPassword.Checked Then
                 ' In the username and password branch, both fields must be filled and a table or
@@ -417,6 +416,8 @@ Public Class DatabaseSQLServer
                 End With
 
             Else
+                ' An order page never visited is built from the checks first.
+                Me.PopulateSortedDataColumns()
                 With Me.ListBoxSortedDataColumns
                     For i As Integer = 0 To .Items.Count - 1
                         Columns.Add(.Items.Item(i).ToString)
@@ -648,10 +649,10 @@ Public Class DatabaseSQLServer
     End Sub
 
     Private Function DataConnectionWithoutDatabaseInfo() As Boolean
+        Dim ServerConnection As SqlConnection = Nothing
         Try
             Me.Cursor = Cursors.WaitCursor
             Me.ComboBoxDatabase.Items.Clear()
-            Dim ServerConnection As SqlConnection
 
             Dim conn As New ValneRio.TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
             With conn
@@ -684,6 +685,7 @@ Public Class DatabaseSQLServer
 
         Finally
             Me.Cursor = Cursors.Default
+            If ServerConnection IsNot Nothing Then ServerConnection.Close()
 
         End Try
     End Function
@@ -725,9 +727,9 @@ Public Class DatabaseSQLServer
 
         End If
 
-        ' The column list is cached per table name or query text. It reloads only when that text
-        ' changes, not when the connection settings change.
-        If Me.ListBoxDataColumns.Tag <> SQL Then
+        ' The column list is cached per server, database and table name or query text. It reloads
+        ' when one of them changes.
+        If Me.ListBoxDataColumns.Tag <> Me.Server & " " & Me.Database & " " & SQL Then
 
             Me.Cursor = Cursors.WaitCursor
 
@@ -781,7 +783,7 @@ Public Class DatabaseSQLServer
 
             ' The query text is stored even when loading failed, so the same text is not retried
             ' until it changes.
-            Me.ListBoxDataColumns.Tag = SQL
+            Me.ListBoxDataColumns.Tag = Me.Server & " " & Me.Database & " " & SQL
 
         End If
 
@@ -820,8 +822,9 @@ Public Class DatabaseSQLServer
 
     Private Sub ListBoxDataColumns_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
         ' Clearing the tag forces page 5 to rebuild its list from the new checked set, which drops
-        ' any order already chosen there.
+        ' any order already chosen there. Next follows the check once it is made.
         Me.ListBoxSortedDataColumns.Tag = ""
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
     End Sub
 
     Private Sub ListBoxDataColumns_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged

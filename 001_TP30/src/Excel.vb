@@ -171,8 +171,8 @@ Public Class Excel
             AllValid = False
             Exit Function
         End If
-        ' This checks for a selected row, not for checked columns.
-        If ListBoxDataColumns.SelectedIndex = -1 Then
+        ' At least one column must be checked.
+        If ListBoxDataColumns.CheckedItems.Count = 0 Then
             AllValid = False
             Exit Function
         End If
@@ -253,6 +253,8 @@ Public Class Excel
                     Next
                 End With
             Else
+                ' An order page never visited is built from the checks first.
+                PopulateSortedDataColumns()
                 With ListBoxSortedDataColumns
                     For datacolumn As Integer = 0 To .Items.Count - 1
                         lstSortedDataColumns.Add(.Items(datacolumn).ToString())
@@ -343,6 +345,7 @@ Public Class Excel
 #Region " DataSheets"
 
     Public Sub PopulateDataSheets()
+        Dim Connection As OleDbConnection = Nothing
         Try
             ' The tag holds the file the list was last read from, so the schema is only queried
             ' again when the file changes.
@@ -351,7 +354,7 @@ Public Class Excel
                 Dim tpc As New TickerPoint.Library.TPConnection(Globals.ThisAddIn.Application.ActivePresentation.FullName)
                 tpc.Type = TickerPoint.Library.TPConnection.enumConnectionTypes.ExcelSpreadSheet
                 tpc.Excel.Filename = File
-                Dim Connection As New OleDbConnection(tpc.Excel.ConnectionString())
+                Connection = New OleDbConnection(tpc.Excel.ConnectionString())
                 Connection.Open()
                 Dim Schema As DataTable = Connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
                 ' Populate datasheets
@@ -373,7 +376,8 @@ Public Class Excel
                 ListBoxDataSheet.Tag = File
             End If
         Catch ex As Exception
-            Throw New Exception("Error reading datasheets from file " & TextBoxFile.Text)
+            If Connection IsNot Nothing Then Connection.Close()
+            MsgBox("Error reading datasheets from file " & TextBoxFile.Text & ". " & ex.Message, , My.Application.Info.ProductName)
         End Try
     End Sub
 
@@ -467,8 +471,10 @@ Public Class Excel
 
     Private Sub ListBoxDataColumns_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
         ' Clearing the tag forces page 5 to rebuild its list from the checked columns. That
-        ' rebuild discards any order set with the up and down buttons.
+        ' rebuild discards any order set with the up and down buttons. Next follows the check
+        ' once it is made.
         ListBoxSortedDataColumns.Tag = ""
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
     End Sub
 
     Private Sub ListBoxDataColumns_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged
@@ -528,7 +534,7 @@ Public Class Excel
 
         ' First page
         If (Me._ActivePage = 3) Then _
-            Me.ButtonNext.Enabled = (Me.ListBoxDataColumns.CheckedItems.Count > 1)
+            Me.ButtonNext.Enabled = (Me.ListBoxDataColumns.CheckedItems.Count > 0)
 
         ' Second page
         Me.TextBoxCustomFilter.Enabled = Me.CheckBoxCustomFilter.Checked

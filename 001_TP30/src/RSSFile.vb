@@ -145,13 +145,12 @@ Public Class RSSFile
     Public Function AllValid() As Boolean
 
         AllValid = True
-        ' The column rule uses SelectedIndex, which PopulateDataColumns sets to 0 whenever at
-        ' least one column loads. Checked items are not examined.
+        ' At least one column must be checked.
         If TextBoxFile.Text.Length = 0 Then
             AllValid = False
         ElseIf Not InternetFile(TextBoxFile.Text) And Not System.IO.File.Exists(TextBoxFile.Text) Then
             AllValid = False
-        ElseIf ListBoxDataColumns.SelectedIndex = -1 Then
+        ElseIf ListBoxDataColumns.CheckedItems.Count = 0 Then
             AllValid = False
         End If
 
@@ -213,6 +212,8 @@ Public Class RSSFile
                     Next i
                 End With
             Else
+                ' An order page never visited is built from the checks first.
+                PopulateSortedDataColumns()
                 With ListBoxSortedDataColumns
                     For i As Integer = 0 To .Items.Count - 1
                         DataColumns.Add(.Items(i).ToString)
@@ -358,14 +359,14 @@ Public Class RSSFile
 
     End Sub
     ''' <summary>
-    ''' ItemCheck is raised before the new check state is applied, so SetControls still sees the old
-    ''' CheckedItems count. Blanking the Tag makes page 5 rebuild its list in checklist order,
+    ''' ItemCheck is raised before the new check state is applied, so SetControls runs once the
+    ''' check has changed. Blanking the Tag makes page 5 rebuild its list in checklist order,
     ''' dropping any reordering.
     ''' </summary>
     Private Sub ListBoxDataColumns_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
 
         ListBoxSortedDataColumns.Tag = ""
-        SetControls()
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
 
     End Sub
     Private Sub ListBoxDataColumns_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged

@@ -40,10 +40,13 @@ Public Class TPRuntime
 
             Dim sz As Size = TickerPointScreen()
             ' The 800/600 defaults are always replaced here. The factors turn slide points into
-            ' pixels of the screen the show runs on.
+            ' pixels of the screen the show runs on. The show keeps the slide's aspect ratio, so
+            ' both axes take the smaller factor.
             factorl = sz.Width / lef
             sz = TickerPointScreen()
             factort = sz.Height / top
+            factorl = Math.Min(factorl, factort)
+            factort = factorl
 
             Dim AllShapes As List(Of Process) = New List(Of System.Diagnostics.Process)
 
@@ -220,9 +223,9 @@ Public Class TPRuntime
 
                 serprops.Speed = tpprops.Speed
 
-                ' Slide positions are in points and are scaled on each axis separately. For
-                ' example, a 960 pt wide slide on a 1920 px screen gives factorx 2, so a shape at
-                ' Left 100 pt starts at 200 px.
+                ' Slide positions are in points and are scaled by the show's factor. For example,
+                ' a 960 pt wide slide on a 1920 px screen gives factorx 2, so a shape at Left
+                ' 100 pt starts at 200 px.
                 serprops.Top = sh.Top * factory
                 serprops.Left = sh.Left * factorx
                 serprops.Width = sh.Width * factorx
@@ -230,10 +233,11 @@ Public Class TPRuntime
 
                 ' The offset is already in screen pixels, so it is added after scaling. For
                 ' example, a secondary screen at Left 1920 and a scaled Left of 200 give 2120.
-                ' Each use re-reads the registry and the screen list.
+                ' So is half the black band the show leaves beside or above a slide of another
+                ' aspect ratio. Each use re-reads the registry and the screen list.
                 With serprops
-                    .Top += TickerPointScreenOffset.Height
-                    .Left += TickerPointScreenOffset.Width
+                    .Top += TickerPointScreenOffset.Height + (TickerPointScreen.Height - _Presentation.PageSetup.SlideHeight * factory) / 2
+                    .Left += TickerPointScreenOffset.Width + (TickerPointScreen.Width - _Presentation.PageSetup.SlideWidth * factorx) / 2
                 End With
 
                 serprops.FontSize = sh.TextFrame.TextRange.Font.Size * 96 / 72

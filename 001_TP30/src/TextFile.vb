@@ -205,6 +205,8 @@ Public Class TextFile
                     Next i
                 End With
             Else
+                ' An order page never visited is built from the checks first.
+                PopulateSortedDataColumns()
                 With ListBoxSortedDataColumns
                     For i As Integer = 0 To .Items.Count - 1
                         DataColumns.Add(.Items(i).ToString)
@@ -335,9 +337,10 @@ Public Class TextFile
     End Sub
     Private Sub ListBoxDataColumns_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
         ' Clearing the Tag forces the order list to be rebuilt the next time page 5 opens.
+        ' ItemCheck comes before the check changes, so SetControls runs after it.
         ListBoxSortedDataColumns.Tag = ""
         IsValid()
-        SetControls()
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
     End Sub
     Private Sub ListBoxDataColumns_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged
         IsValid()

@@ -506,7 +506,7 @@ Partial Public NotInheritable Class ThisAddIn
                         For Each prc As Process In _ListOfProcesses
                             ' Each process is tried on its own pass, and an error on one is
                             ' dropped so the window activation above still repeats.
-                            Dim hWnd As Long = prc.Handle.ToInt32
+                            Dim hWnd As Long = prc.MainWindowHandle.ToInt32
                             If hWnd > 0 Then
                                 hWnd = ShowWindow(hWnd, 9)
                             End If
@@ -596,9 +596,9 @@ Partial Public NotInheritable Class ThisAddIn
                         For attempt As Integer = 1 To 5 Step 1
                             Try
 
-                                ' The full path of the active presentation is passed as the
-                                ' name to look for in window titles.
-                                SlideShowBringToFront(Globals.ThisAddIn.Application.ActivePresentation.FullName)
+                                ' Window titles hold the file name of the presentation, not its
+                                ' path, so that name is looked for.
+                                SlideShowBringToFront(Globals.ThisAddIn.Application.ActivePresentation.Name)
 
                                 Exit For
 
@@ -646,10 +646,10 @@ Partial Public NotInheritable Class ThisAddIn
                     Dim st As String = name
                     st = st.Replace(".pptx", "")
                     st = st.Replace(".ppsx", "")
-                    st = st.Replace(".ppt", "")
-                    st = st.Replace(".pps", "")
                     st = st.Replace(".pptm", "")
                     st = st.Replace(".ppsm", "")
+                    st = st.Replace(".ppt", "")
+                    st = st.Replace(".pps", "")
 
                     ' The window title is matched on the name in square brackets, first as
                     ' passed in. If the name has a presentation extension, it is then matched

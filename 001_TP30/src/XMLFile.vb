@@ -166,7 +166,7 @@ Public Class XMLFile
             AllValid = False
         ElseIf Me.ListBoxTables.SelectedIndex = -1 Then
             AllValid = False
-        ElseIf Me.ListBoxDataColumns.SelectedIndex = -1 Then
+        ElseIf Me.ListBoxDataColumns.CheckedItems.Count = 0 Then
             AllValid = False
         End If
 
@@ -194,6 +194,7 @@ Public Class XMLFile
         End Get
         Set(ByVal Value As String)
             Me.TextBoxFile.Text = Value
+            PopulateTables()
         End Set
     End Property
     Overloads Property DataTable() As String
@@ -237,6 +238,8 @@ Public Class XMLFile
                     Next
                 End With
             Else
+                ' An order page never visited is built from the checks first.
+                Me.PopulateSortedDataColumns()
                 With Me.ListBoxSortedDataColumns
                     For c As Integer = 0 To .Items.Count - 1
                         list.Add(.Items(c).ToString)
@@ -284,6 +287,9 @@ Public Class XMLFile
 
     Sub PopulateTables()
         Try
+            ' The tables are read again only for another file, whose list replaces the old one.
+            If Me.ListBoxTables.Tag = Me.TextBoxFile.Text Then Exit Sub
+            Me.ListBoxTables.Items.Clear()
             Dim ds As New DataSet
 
             Dim settings As New System.Xml.XmlReaderSettings()
@@ -296,11 +302,12 @@ Public Class XMLFile
                 ds.ReadXml(reader)
             End Using
             For Each dt As DataTable In ds.Tables
-                ' The list is only appended to. Contains keeps a table name from appearing twice.
+                ' Contains keeps a table name from appearing twice.
                 If Not Me.ListBoxTables.Items.Contains(dt.TableName) Then
                     Me.ListBoxTables.Items.Add(dt.TableName)
                 End If
             Next
+            Me.ListBoxTables.Tag = Me.TextBoxFile.Text
         Catch ex As Exception
             MsgBox("Error reading datatables from url " & Me.TextBoxFile.Text & ". " & ex.Message,, My.Application.Info.ProductName)
         End Try
@@ -313,10 +320,14 @@ Public Class XMLFile
         Me.OpenFileDialog1.FileName = TextBoxFile.Text
         If Me.OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             Me.TextBoxFile.Text = Me.OpenFileDialog1.FileName
+            Me.PopulateTables()
             Me.IsValid()
         End If
     End Sub
-    Private Sub TextBoxFile_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxFile.TextChanged
+    ''' <summary>
+    ''' A typed file or address is read once the user leaves the box, not on each keystroke.
+    ''' </summary>
+    Private Sub TextBoxFile_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxFile.Leave
         PopulateTables()
     End Sub
 
@@ -396,9 +407,10 @@ Public Class XMLFile
     End Sub
 
     Private Sub ListBoxDataColumns_ItemCheck(ByVal sender As Object, ByVal e As ItemCheckEventArgs) Handles ListBoxDataColumns.ItemCheck
-        ' Clearing the tag forces page 5 to rebuild from the new checks.
+        ' Clearing the tag forces page 5 to rebuild from the new checks. ItemCheck comes before
+        ' the check changes, so SetControls runs after it.
         Me.ListBoxSortedDataColumns.Tag = ""
-        SetControls()
+        If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf SetControls))
     End Sub
 
     Private Sub ListBoxDataColumns_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListBoxDataColumns.SelectedIndexChanged

@@ -844,7 +844,7 @@ Partial Public Class RibbonTP
             ElseIf pptShapes.ShapeRange.Type = MsoShapeType.msoPlaceholder Then
                 ' Only title, centered title and subtitle placeholders qualify. Body and other
                 ' placeholders give Nothing.
-                Select Case pptShapes.ShapeRange.PlaceholderFormat.Type
+                Select Case pptShapes.ShapeRange(1).PlaceholderFormat.Type
                     Case PowerPoint.PpPlaceholderType.ppPlaceholderTitle, PowerPoint.PpPlaceholderType.ppPlaceholderCenterTitle, PowerPoint.PpPlaceholderType.ppPlaceholderSubtitle
                         ActiveShape = pptShapes.ShapeRange(1)
                 End Select

@@ -205,8 +205,8 @@ Public Class ucTicker
             Stopping = False
 
             Me.VerticalAlignment = Windows.VerticalAlignment.Center
-            ' _tpprops must be set before this call; otherwise the exception is caught and nothing
-            ' starts. Line breaks become spaces so the text stays on one line.
+            ' _tpprops must be set before this call; otherwise the exception is caught, reported
+            ' through LogEvent, and nothing starts. Line breaks become spaces so the text stays on one line.
             Ticker.Text = OneLineText(_tpprops.ToTicker)
 
             Ticker.FontFamily = _fontfamily
@@ -246,21 +246,23 @@ Public Class ucTicker
 
                 tickerspan = New Duration(TimeSpan.FromMilliseconds((_ParentWidth + Ticker.ActualWidth) * complete))
 
-                ' The end point lies 50 px beyond the canvas width, so the text has fully left the
-                ' edge before Completed fires.
+                ' The end point lies 50 px beyond the parent width, which the canvas has just been
+                ' given, so the text has fully left the edge before Completed fires.
                 Dim ts As Integer = 50
 
                 Select Case _direction
                     Case enumTickerDirection.LeftToRight
-                        daX = New Media.Animation.DoubleAnimation(0 - Ticker.ActualWidth, canvas1.ActualWidth + ts, tickerspan)
+                        daX = New Media.Animation.DoubleAnimation(0 - Ticker.ActualWidth, _ParentWidth + ts, tickerspan)
                         ' Starting an animation on the same property replaces the running one.
                         ' Because daX is reassigned, Completed is handled for the newest
                         ' animation.
                         Ticker.BeginAnimation(Canvas.LeftProperty, daX)
                     Case enumTickerDirection.RightToLeft
-                        daX = New Media.Animation.DoubleAnimation(0 - Ticker.ActualWidth, canvas1.ActualWidth + ts, tickerspan)
+                        daX = New Media.Animation.DoubleAnimation(0 - Ticker.ActualWidth, _ParentWidth + ts, tickerspan)
                         ' Animates Canvas.Right over the same range, so the text enters at the
-                        ' right edge and moves left.
+                        ' right edge and moves left. A Canvas.Left held from a left-to-right pass would
+                        ' win over Canvas.Right, so it is removed first.
+                        Ticker.BeginAnimation(Canvas.LeftProperty, Nothing)
                         Ticker.BeginAnimation(Canvas.RightProperty, daX)
                 End Select
 
@@ -268,6 +270,7 @@ Public Class ucTicker
 
             Exit Sub
         Catch ex As Exception
+            RaiseEvent LogEvent(EventLogEntryType.Error, "StartTicker failed: " & ex.Message)
         End Try
 
     End Sub

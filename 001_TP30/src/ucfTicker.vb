@@ -101,7 +101,7 @@ Public Class ucfTicker
             ' started.
             Me.Height = usercontrolticker.Ticker.ActualHeight
         Catch ex As Exception
-
+            PPLIB.Logging.LogMessageToFile("Ticker start failed: " & ex.Message)
         End Try
 
     End Sub

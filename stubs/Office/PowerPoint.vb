@@ -109,6 +109,12 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class Presentation
         Public ReadOnly Property Application As Application
         Public Property FullName As String
+        ''' <summary>The file name without its folder, as in the window titles.</summary>
+        Public ReadOnly Property Name As String
+            Get
+                Return IO.Path.GetFileName(FullName)
+            End Get
+        End Property
         Public Property Saved As MsoTriState = MsoTriState.msoTrue
         Public ReadOnly Property SlideMaster As New Master
         Public ReadOnly Property PageSetup As New PageSetup
