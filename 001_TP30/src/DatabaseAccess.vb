@@ -599,7 +599,10 @@ Public Class DatabaseAccess
             ListBoxDataColumns.Items.Add(dc.ColumnName)
           Next
 
-        Catch
+        Catch ex As Exception
+          Me.Cursor = Cursors.Default
+          MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+          Exit Sub
         End Try
 
       End With
@@ -609,8 +612,7 @@ Public Class DatabaseAccess
       'Set the mouse pointer back to default
       Me.Cursor = Cursors.Default
 
-      ' Set even when the query failed and the list is empty, so the same SQL is not queried again
-      ' until it changes.
+      ' Set only when the query ran; a failure was shown above.
       ListBoxDataColumns.Tag = Me.Database & " " & strSQL
 
     End If

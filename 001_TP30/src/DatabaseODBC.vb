@@ -592,15 +592,17 @@ Public Class DatabaseODBC
                     .Database.SQL = TextBoxCustomSQL.Text
                     .Database.TableDirect = False
                 End If
-                ' Any failure while opening the data leaves the column list empty. Page 3 then
-                ' keeps Next disabled because nothing can be checked. The Tag is still set, so the
-                ' same name is not retried.
+                ' A failure while opening the data is shown and leaves the column list empty and
+                ' the Tag unset, so the next visit to page 3 tries again.
                 Try
                     .Database.OpenData()
                     For Each column As DataColumn In .DataTable.Columns
                         ListBoxDataColumns.Items.Add(column.ColumnName)
                     Next
-                Catch
+                Catch ex As Exception
+                    Cursor = Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
                 If ListBoxDataColumns.Items.Count > 0 Then ListBoxDataColumns.SelectedIndex = 0
             End With

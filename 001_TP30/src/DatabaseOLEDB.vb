@@ -517,13 +517,16 @@ Public Class DatabaseOLEDB
                 End If
                 ' Open the database and get all the column names
                 Try
-                    ' Any error leaves the list empty, so Next stays disabled on page 3. The tag
-                    ' is still set afterwards, so the same SQL is not read again until it changes.
+                    ' An error is shown and leaves the list empty and the tag unset, so the next
+                    ' visit to page 3 reads again.
                     .Database.OpenData()
                     For Each Column As DataColumn In .DataTable.Columns
                         ListBoxDataColumns.Items.Add(Column.ColumnName)
                     Next
-                Catch
+                Catch ex As Exception
+                    Me.Cursor = Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
 
                 ' Set the selected index to the first item of the list

@@ -768,7 +768,10 @@ Public Class DatabaseSQLServer
                     For Each column As DataColumn In .DataTable.Columns
                         Me.ListBoxDataColumns.Items.Add(column.ColumnName)
                     Next
-                Catch
+                Catch ex As Exception
+                    Me.Cursor = Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
 
             End With
@@ -781,8 +784,7 @@ Public Class DatabaseSQLServer
 
             Me.Cursor = Cursors.Default
 
-            ' The query text is stored even when loading failed, so the same text is not retried
-            ' until it changes.
+            ' The key is stored only after the columns loaded; a failure was shown above.
             Me.ListBoxDataColumns.Tag = Me.Server & " " & Me.Database & " " & SQL
 
         End If

@@ -422,14 +422,16 @@ Public Class Excel
 
                 'Populate datacolumns listbox
                 Try
-                    ' A failed read is swallowed and leaves the list empty. Because the tag is
-                    ' still stored below, no reread happens until one of the four inputs changes.
+                    ' A failed read is shown and leaves the list empty and the tag unset, so the
+                    ' next visit reads again.
                     .Excel.OpenData()
                     For Each column As DataColumn In .DataTable.Columns
                         ListBoxDataColumns.Items.Add(column.ColumnName)
                     Next
-                Catch
-
+                Catch ex As Exception
+                    Me.Cursor = Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
                 If ListBoxDataColumns.Items.Count > 0 Then ListBoxDataColumns.SelectedIndex = 0
 

@@ -313,8 +313,8 @@ Public Class RSSFile
                 .RSS.DataTable = DataTable
 
                 PPLIB.Logging.LogMessageToFile("PopulateDataColumns 3 ")
-                ' A feed that fails to open is only logged. The list stays empty, so nothing can
-                ' be checked and Next on page 3 stays disabled.
+                ' A feed that fails to open is logged and shown. The list stays empty and the Tag
+                ' unset, so the next visit reads the feed again.
                 Try
                     .RSS.OpenData()
                     PPLIB.Logging.LogMessageToFile("PopulateDataColumns 4 " & .DataTable.Columns.Count & " columns")
@@ -324,6 +324,9 @@ Public Class RSSFile
                     Next
                 Catch ex As Exception
                     PPLIB.Logging.LogMessageToFile("Problem while opening feed " & ex.Message)
+                    Me.Cursor = Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
                 PPLIB.Logging.LogMessageToFile("PopulateDataColumns 6 ")
                 If ListBoxDataColumns.Items.Count > 0 Then
@@ -332,8 +335,7 @@ Public Class RSSFile
                 End If
             End With
             Me.Cursor = Cursors.Default
-            ' The Tag is stored even when opening the feed failed, so the same address is not read
-            ' again until File changes.
+            ' The Tag is stored only after the feed opened.
             ListBoxDataColumns.Tag = File & " " & DataTable
             PPLIB.Logging.LogMessageToFile("PopulateDataColumns 8 ")
         End If

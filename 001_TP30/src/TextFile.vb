@@ -301,22 +301,24 @@ Public Class TextFile
                 TPConn.Textfile.FileName = File
                 TPConn.Textfile.FirstRowFieldNames = FirstRowContainsFieldNames
                 TPConn.Textfile.Separator = Separator
-                ' Any read error is swallowed and leaves the list empty, which keeps Next disabled
-                ' on page 3.
+                ' A read error is shown and leaves the list empty and the key unset, so the next
+                ' visit reads again.
                 Try
                     TPConn.Textfile.OpenData()
                     For Each Column As DataColumn In TPConn.DataTable.Columns
                         ListBoxDataColumns.Items.Add(Column.ColumnName)
                     Next Column
-                Catch
+                Catch ex As Exception
+                    Me.Cursor = Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
                 If ListBoxDataColumns.Items.Count > 0 Then
                     ListBoxDataColumns.SelectedIndex = 0
                 End If
             End Using
             Me.Cursor = Cursors.Default
-            ' The key is stored even after a failed read, so the same settings are not read again
-            ' until one of them changes.
+            ' The key is stored only after a successful read.
             ListBoxDataColumns.Tag = File & " " & Separator & " " & CheckBoxFirstRowContainsFieldNames.Checked.ToString
         End If
     End Sub

@@ -366,14 +366,17 @@ Public Class XMLFile
                 .Type = ValneRio.TickerPoint.Library.TPConnectionObject.enumConnectionTypes.XML
                 .XML.Filename = Me.File
                 .XML.DataTable = Me.DataTable
-                ' A failed open leaves the list empty, but the key is still stored, so the same
-                ' file and table are not retried until one of them changes.
+                ' A failed open is shown and leaves the list empty and the key unset, so the
+                ' next visit tries again.
                 Try
                     .XML.OpenData()
                     For Each dc As DataColumn In .DataTable.Columns
                         ListBoxDataColumns.Items.Add(dc.ColumnName)
                     Next dc
-                Catch
+                Catch ex As Exception
+                    Me.Cursor = Windows.Forms.Cursors.Default
+                    MsgBox("Error reading the data columns. " & ex.Message, , My.Application.Info.ProductName)
+                    Exit Sub
                 End Try
                 If ListBoxDataColumns.Items.Count > 0 Then
                     ListBoxDataColumns.SelectedIndex = 0
