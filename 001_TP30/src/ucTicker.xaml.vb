@@ -206,7 +206,8 @@ Public Class ucTicker
 
             Me.VerticalAlignment = Windows.VerticalAlignment.Center
             ' _tpprops must be set before this call; otherwise the exception is caught, reported
-            ' through LogEvent, and nothing starts. Line breaks become spaces so the text stays on one line.
+            ' through LogEvent, and nothing starts. Line breaks become spaces so the text stays on
+            ' one line.
             Ticker.Text = OneLineText(_tpprops.ToTicker)
 
             Ticker.FontFamily = _fontfamily
