@@ -235,9 +235,10 @@ Public Class TPRuntime
                 ' example, a secondary screen at Left 1920 and a scaled Left of 200 give 2120.
                 ' So is half the black band the show leaves beside or above a slide of another
                 ' aspect ratio. Each use re-reads the registry and the screen list.
+                Dim screen As Size = TickerPointScreen()
                 With serprops
-                    .Top += TickerPointScreenOffset.Height + (TickerPointScreen.Height - _Presentation.PageSetup.SlideHeight * factory) / 2
-                    .Left += TickerPointScreenOffset.Width + (TickerPointScreen.Width - _Presentation.PageSetup.SlideWidth * factorx) / 2
+                    .Top += TickerPointScreenOffset.Height + (screen.Height - _Presentation.PageSetup.SlideHeight * factory) / 2
+                    .Left += TickerPointScreenOffset.Width + (screen.Width - _Presentation.PageSetup.SlideWidth * factorx) / 2
                 End With
 
                 serprops.FontSize = sh.TextFrame.TextRange.Font.Size * 96 / 72
