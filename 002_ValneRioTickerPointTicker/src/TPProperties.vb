@@ -67,7 +67,7 @@ Public Class TPProperties
             Dim pvalue As String = _shape.Tags.Value(i)
             Select Case pname
                 Case ccConnectionPrefix
-                    Dim pparts() As String = Split(pvalue.ToString, vbLf)
+                    Dim pparts() As String = Split(pvalue, ccSeparator)
                     _conn = New TickerPoint.Library.TPConnection(presentation.FullName)
                     _conn.Number = "1"
                     _conn.Type = pparts(0)
@@ -136,7 +136,7 @@ Public Class TPProperties
                             _conn.RSS = conn2
                     End Select
                 Case ccConnectionObjectPrefix
-                    Dim pparts() As String = Split(pvalue.ToString, vbLf)
+                    Dim pparts() As String = Split(pvalue, ccSeparator)
                     _connobj.Number = 1
                     _connobj.ConnectionNumber = pparts(0)
                     _connobj.Description = pparts(1)
@@ -231,7 +231,6 @@ Public Class TPProperties
         'Ist die Form anhand des Vorhandenseins der Haupttags als ValneRio Ticker-Form erkennbar?
         For i = 1 To _shape.Tags.Count
             Dim pname As String = _shape.Tags.Name(i)
-            Dim pvalue As String = _shape.Tags.Value(i)
             If pname.StartsWith(ccTagPrefix) Then
                 Return True
             End If
@@ -616,10 +615,10 @@ Public Class TPProperties
                 .TextFrame.VerticalAnchor = Microsoft.Office.Core.MsoVerticalAnchor.msoAnchorMiddle
                 .TextFrame.WordWrap = Microsoft.Office.Core.MsoTriState.msoFalse
                 .TextFrame.TextRange.Text = "Ticker"
-                Top = CSng(.Top)
-                Left = CSng(.Left)
-                Width = CSng(.Width)
-                Height = CSng(.Height)
+                Top = .Top
+                Left = .Left
+                Width = .Width
+                Height = .Height
             End If
         End With
     End Sub
