@@ -605,23 +605,23 @@ Module Database
             row("Sequence") = i + 1
             ' These columns keep the default MaxLength of -1, so TrimLength returns their values
             ' whole.
-            row("Author") = TrimLength(CStr(irss.Items(i).Author), table.Columns("Author").MaxLength)
-            row("Category") = TrimLength(CStr(irss.Items(i).Category), table.Columns("Category").MaxLength)
-            row("CategoryDomain") = TrimLength(CStr(irss.Items(i).CategoryDomain), table.Columns("CategoryDomain").MaxLength)
+            row("Author") = TrimLength(irss.Items(i).Author, table.Columns("Author").MaxLength)
+            row("Category") = TrimLength(irss.Items(i).Category, table.Columns("Category").MaxLength)
+            row("CategoryDomain") = TrimLength(irss.Items(i).CategoryDomain, table.Columns("CategoryDomain").MaxLength)
             row("Comments") = irss.Items(i).Comments
             row("Description") = irss.Items(i).Description
-            row("Link") = TrimLength(CStr(irss.Items(i).Link), table.Columns("Link").MaxLength)
+            row("Link") = TrimLength(irss.Items(i).Link, table.Columns("Link").MaxLength)
 
             ' The IsDate test runs under the thread's current culture, but the value is parsed as
             ' en-US.
             If IsDate(irss.Items(i).PubDate) Then
-               row("PubDate") = ConvertDateToLocalCulture(CStr(irss.Items(i).PubDate))
+               row("PubDate") = ConvertDateToLocalCulture(irss.Items(i).PubDate)
             Else
                row("PubDate") = DBNull.Value
             End If
 
-            row("Source") = TrimLength(CStr(irss.Items(i).Source), table.Columns("Source").MaxLength)
-            row("SourceURL") = TrimLength(CStr(irss.Items(i).SourceURL), table.Columns("SourceURL").MaxLength)
+            row("Source") = TrimLength(irss.Items(i).Source, table.Columns("Source").MaxLength)
+            row("SourceURL") = TrimLength(irss.Items(i).SourceURL, table.Columns("SourceURL").MaxLength)
             row("Title") = irss.Items(i).Title
 
             table.Rows.Add(row)

@@ -664,7 +664,7 @@ Partial Public NotInheritable Class ThisAddIn
                     End If
 
                     If SlideshowFound Then
-                        Dim WinTitle As String = P.MainWindowTitle.ToString
+                        Dim WinTitle As String = P.MainWindowTitle
                         FindWindow(Nothing, WinTitle)
                         retVal = P.MainWindowHandle.ToInt32
                         If retVal > 0 Then
