@@ -327,7 +327,6 @@ Class Application
                         .TickerFontFamily = sp.FontFamily
                         pplib.Logging.LogMessageToFile("TickerFontSize: " & w.TickerFontSize)
                         pplib.Logging.LogMessageToFile("TickerFontFamily: " & w.TickerFontFamily)
-                        Dim a As Integer = System.Drawing.Color.FromArgb(sp.TickerForeColor).A
                         Dim r As Integer = System.Drawing.Color.FromArgb(sp.TickerForeColor).R
                         Dim g As Integer = System.Drawing.Color.FromArgb(sp.TickerForeColor).G
                         Dim b As Integer = System.Drawing.Color.FromArgb(sp.TickerForeColor).B

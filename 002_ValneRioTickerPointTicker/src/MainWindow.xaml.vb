@@ -111,7 +111,7 @@ Partial Public Class MainWindow
                 pplib.Logging.LogMessageToFile("Ticker text: " & .TickerTextToDisplay)
                 .TickerTopSpace = 0
 
-                If _verticalAnchor = 1 Then            ' msoAnchorTop
+                If _verticalAnchor = Microsoft.Office.Core.MsoVerticalAnchor.msoAnchorTop Then
                     .TickerTopSpace = 0
                 End If
 
